@@ -1,0 +1,256 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class S10F_BC_CongNoPhaiThuChiTiet
+    Inherits sys_InheritsForm.Template_4
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(S10F_BC_CongNoPhaiThuChiTiet))
+        Me.g = New sg_Controls.sg_Grid()
+        Me.btnF8 = New System.Windows.Forms.Button()
+        Me.btnF6 = New System.Windows.Forms.Button()
+        Me.btnF9 = New System.Windows.Forms.Button()
+        Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
+        Me.txtDauKy = New sg_Controls.sg_TextBox()
+        Me.Label3 = New System.Windows.Forms.Label()
+        Me.lblTenKhach = New System.Windows.Forms.Label()
+        Me.lblMaKhach = New System.Windows.Forms.Label()
+        Me.Label1 = New System.Windows.Forms.Label()
+        Me.txtCuoiKy = New sg_Controls.sg_TextBox()
+        CType(Me.g, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.SuspendLayout()
+        '
+        'btnF1
+        '
+        Me.btnF1.TabIndex = 7
+        '
+        'btnF11
+        '
+        Me.btnF11.TabIndex = 8
+        '
+        'btnESC
+        '
+        Me.btnESC.TabIndex = 6
+        '
+        'g
+        '
+        Me.g.aaColNotNull = ""
+        Me.g.AllowEditing = False
+        Me.g.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+            Or System.Windows.Forms.AnchorStyles.Left) _
+            Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
+        Me.g.BorderStyle = C1.Win.C1FlexGrid.Util.BaseControls.BorderStyleEnum.Fixed3D
+        Me.g.ColumnInfo = resources.GetString("g.ColumnInfo")
+        Me.g.ExtendLastCol = True
+        Me.g.Font = New System.Drawing.Font("Arial", 10.0!)
+        Me.g.Location = New System.Drawing.Point(4, 29)
+        Me.g.Name = "g"
+        Me.g.Rows.DefaultSize = 20
+        Me.g.SelectionMode = C1.Win.C1FlexGrid.SelectionModeEnum.Row
+        Me.g.Size = New System.Drawing.Size(775, 473)
+        Me.g.StyleInfo = resources.GetString("g.StyleInfo")
+        Me.g.TabIndex = 0
+        '
+        'btnF8
+        '
+        Me.btnF8.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btnF8.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.btnF8.Image = CType(resources.GetObject("btnF8.Image"), System.Drawing.Image)
+        Me.btnF8.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.btnF8.Location = New System.Drawing.Point(589, 532)
+        Me.btnF8.Margin = New System.Windows.Forms.Padding(3, 4, 3, 4)
+        Me.btnF8.Name = "btnF8"
+        Me.btnF8.Size = New System.Drawing.Size(54, 25)
+        Me.btnF8.TabIndex = 4
+        Me.btnF8.Tag = "S"
+        Me.btnF8.Text = "Export"
+        Me.btnF8.TextAlign = System.Drawing.ContentAlignment.MiddleRight
+        Me.ToolTip1.SetToolTip(Me.btnF8, "F8")
+        Me.btnF8.UseVisualStyleBackColor = True
+        '
+        'btnF6
+        '
+        Me.btnF6.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btnF6.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.btnF6.Image = CType(resources.GetObject("btnF6.Image"), System.Drawing.Image)
+        Me.btnF6.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.btnF6.Location = New System.Drawing.Point(514, 532)
+        Me.btnF6.Margin = New System.Windows.Forms.Padding(3, 4, 3, 4)
+        Me.btnF6.Name = "btnF6"
+        Me.btnF6.Size = New System.Drawing.Size(59, 25)
+        Me.btnF6.TabIndex = 1
+        Me.btnF6.Tag = "S"
+        Me.btnF6.Text = "Tìm"
+        Me.btnF6.TextAlign = System.Drawing.ContentAlignment.MiddleRight
+        Me.ToolTip1.SetToolTip(Me.btnF6, "F6")
+        Me.btnF6.UseVisualStyleBackColor = True
+        '
+        'btnF9
+        '
+        Me.btnF9.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btnF9.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.btnF9.Image = CType(resources.GetObject("btnF9.Image"), System.Drawing.Image)
+        Me.btnF9.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.btnF9.Location = New System.Drawing.Point(644, 532)
+        Me.btnF9.Margin = New System.Windows.Forms.Padding(3, 4, 3, 4)
+        Me.btnF9.Name = "btnF9"
+        Me.btnF9.Size = New System.Drawing.Size(54, 25)
+        Me.btnF9.TabIndex = 5
+        Me.btnF9.Tag = "S"
+        Me.btnF9.Text = "In ấn"
+        Me.btnF9.TextAlign = System.Drawing.ContentAlignment.MiddleRight
+        Me.ToolTip1.SetToolTip(Me.btnF9, "F9")
+        Me.btnF9.UseVisualStyleBackColor = True
+        '
+        'txtDauKy
+        '
+        Me.txtDauKy.aaAcceptNextControl = True
+        Me.txtDauKy.aaBorderLine = False
+        Me.txtDauKy.aaCustomFormat = "##,##0.########"
+        Me.txtDauKy.aaDecimalPoint = False
+        Me.txtDauKy.aaFontText = New System.Drawing.Font("Arial", 11.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.txtDauKy.aaForeColor = System.Drawing.SystemColors.WindowText
+        Me.txtDauKy.aaForeColorLabel = System.Drawing.Color.Black
+        Me.txtDauKy.aaFormatThousands = False
+        Me.txtDauKy.aaLabel = "Phải thu ĐK"
+        Me.txtDauKy.aaLabelSize = 10
+        Me.txtDauKy.aaLabelWidth = 90
+        Me.txtDauKy.aaMultiline = False
+        Me.txtDauKy.aaOnlyNumber = True
+        Me.txtDauKy.aaReadOnly = True
+        Me.txtDauKy.aaSelectAllFocus = True
+        Me.txtDauKy.aaText = "0"
+        Me.txtDauKy.aaTextAlign = System.Windows.Forms.HorizontalAlignment.Right
+        Me.txtDauKy.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.txtDauKy.AutoSizeMode = System.Windows.Forms.AutoSizeMode.GrowAndShrink
+        Me.txtDauKy.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.txtDauKy.Location = New System.Drawing.Point(514, 2)
+        Me.txtDauKy.Name = "txtDauKy"
+        Me.txtDauKy.Size = New System.Drawing.Size(264, 24)
+        Me.txtDauKy.TabIndex = 9
+        '
+        'Label3
+        '
+        Me.Label3.Location = New System.Drawing.Point(205, 3)
+        Me.Label3.Name = "Label3"
+        Me.Label3.Size = New System.Drawing.Size(80, 18)
+        Me.Label3.TabIndex = 22
+        Me.Label3.Text = "Tên khách:"
+        Me.Label3.TextAlign = System.Drawing.ContentAlignment.MiddleRight
+        '
+        'lblTenKhach
+        '
+        Me.lblTenKhach.Location = New System.Drawing.Point(291, 3)
+        Me.lblTenKhach.Name = "lblTenKhach"
+        Me.lblTenKhach.Size = New System.Drawing.Size(218, 18)
+        Me.lblTenKhach.TabIndex = 21
+        Me.lblTenKhach.Tag = "L"
+        Me.lblTenKhach.Text = "ABC"
+        '
+        'lblMaKhach
+        '
+        Me.lblMaKhach.Location = New System.Drawing.Point(83, 3)
+        Me.lblMaKhach.Name = "lblMaKhach"
+        Me.lblMaKhach.Size = New System.Drawing.Size(118, 18)
+        Me.lblMaKhach.TabIndex = 20
+        Me.lblMaKhach.Tag = "L"
+        Me.lblMaKhach.Text = "ABC"
+        '
+        'Label1
+        '
+        Me.Label1.Location = New System.Drawing.Point(1, 3)
+        Me.Label1.Name = "Label1"
+        Me.Label1.Size = New System.Drawing.Size(80, 18)
+        Me.Label1.TabIndex = 19
+        Me.Label1.Text = "Mã khách:"
+        Me.Label1.TextAlign = System.Drawing.ContentAlignment.MiddleRight
+        '
+        'txtCuoiKy
+        '
+        Me.txtCuoiKy.aaAcceptNextControl = True
+        Me.txtCuoiKy.aaBorderLine = False
+        Me.txtCuoiKy.aaCustomFormat = "##,##0.########"
+        Me.txtCuoiKy.aaDecimalPoint = False
+        Me.txtCuoiKy.aaFontText = New System.Drawing.Font("Arial", 11.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.txtCuoiKy.aaForeColor = System.Drawing.SystemColors.WindowText
+        Me.txtCuoiKy.aaForeColorLabel = System.Drawing.Color.Black
+        Me.txtCuoiKy.aaFormatThousands = False
+        Me.txtCuoiKy.aaLabel = "Cuối kỳ"
+        Me.txtCuoiKy.aaLabelSize = 10
+        Me.txtCuoiKy.aaLabelWidth = 90
+        Me.txtCuoiKy.aaMultiline = False
+        Me.txtCuoiKy.aaOnlyNumber = True
+        Me.txtCuoiKy.aaReadOnly = True
+        Me.txtCuoiKy.aaSelectAllFocus = True
+        Me.txtCuoiKy.aaText = "0"
+        Me.txtCuoiKy.aaTextAlign = System.Windows.Forms.HorizontalAlignment.Right
+        Me.txtCuoiKy.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.txtCuoiKy.AutoSizeMode = System.Windows.Forms.AutoSizeMode.GrowAndShrink
+        Me.txtCuoiKy.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.txtCuoiKy.Location = New System.Drawing.Point(510, 506)
+        Me.txtCuoiKy.Name = "txtCuoiKy"
+        Me.txtCuoiKy.Size = New System.Drawing.Size(264, 24)
+        Me.txtCuoiKy.TabIndex = 23
+        '
+        'S10F_BC_CongNoPhaiThuChiTiet
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(7.0!, 16.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.ClientSize = New System.Drawing.Size(784, 562)
+        Me.Controls.Add(Me.txtCuoiKy)
+        Me.Controls.Add(Me.Label3)
+        Me.Controls.Add(Me.lblTenKhach)
+        Me.Controls.Add(Me.lblMaKhach)
+        Me.Controls.Add(Me.Label1)
+        Me.Controls.Add(Me.txtDauKy)
+        Me.Controls.Add(Me.btnF8)
+        Me.Controls.Add(Me.btnF9)
+        Me.Controls.Add(Me.g)
+        Me.Controls.Add(Me.btnF6)
+        Me.Name = "S10F_BC_CongNoPhaiThuChiTiet"
+        Me.Text = "BAO CAO CONG NO PHAI THU CHI TIET MOT KHACH HANG"
+        Me.WindowState = System.Windows.Forms.FormWindowState.Maximized
+        Me.Controls.SetChildIndex(Me.btnF6, 0)
+        Me.Controls.SetChildIndex(Me.g, 0)
+        Me.Controls.SetChildIndex(Me.btnF9, 0)
+        Me.Controls.SetChildIndex(Me.btnF8, 0)
+        Me.Controls.SetChildIndex(Me.btnF1, 0)
+        Me.Controls.SetChildIndex(Me.btnF11, 0)
+        Me.Controls.SetChildIndex(Me.btnESC, 0)
+        Me.Controls.SetChildIndex(Me.txtDauKy, 0)
+        Me.Controls.SetChildIndex(Me.Label1, 0)
+        Me.Controls.SetChildIndex(Me.lblMaKhach, 0)
+        Me.Controls.SetChildIndex(Me.lblTenKhach, 0)
+        Me.Controls.SetChildIndex(Me.Label3, 0)
+        Me.Controls.SetChildIndex(Me.txtCuoiKy, 0)
+        CType(Me.g, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.ResumeLayout(False)
+
+    End Sub
+    Friend WithEvents g As sg_Controls.sg_Grid
+    Public WithEvents btnF8 As System.Windows.Forms.Button
+    Public WithEvents btnF6 As System.Windows.Forms.Button
+    Public WithEvents btnF9 As System.Windows.Forms.Button
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents txtDauKy As sg_Controls.sg_TextBox
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents lblTenKhach As System.Windows.Forms.Label
+    Friend WithEvents lblMaKhach As System.Windows.Forms.Label
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents txtCuoiKy As sg_Controls.sg_TextBox
+End Class

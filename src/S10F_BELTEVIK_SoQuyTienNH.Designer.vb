@@ -1,0 +1,179 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class S10F_BELTEVIK_SoQuyTienNH
+    Inherits sys_InheritsForm.Template_4
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(S10F_BELTEVIK_SoQuyTienNH))
+        Me.btnNhan = New System.Windows.Forms.Button
+        Me.btnBoQua = New System.Windows.Forms.Button
+        Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
+        Me.cboHinhThuc = New sg_Controls.sg_ComboTwoCol
+        Me.dtpDenNgay = New sg_Controls.sg_DateTimePicker
+        Me.dtpTuNgay = New sg_Controls.sg_DateTimePicker
+        Me.Label1 = New System.Windows.Forms.Label
+        Me.SuspendLayout()
+        '
+        'btnF1
+        '
+        Me.btnF1.Location = New System.Drawing.Point(427, -1)
+        Me.btnF1.TabIndex = 6
+        '
+        'btnF11
+        '
+        Me.btnF11.Location = New System.Drawing.Point(405, -1)
+        Me.btnF11.TabIndex = 7
+        '
+        'btnESC
+        '
+        Me.btnESC.Location = New System.Drawing.Point(373, 202)
+        Me.btnESC.Size = New System.Drawing.Size(65, 25)
+        Me.btnESC.TabIndex = 5
+        Me.btnESC.Visible = False
+        '
+        'btnNhan
+        '
+        Me.btnNhan.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
+        Me.btnNhan.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.btnNhan.Image = CType(resources.GetObject("btnNhan.Image"), System.Drawing.Image)
+        Me.btnNhan.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.btnNhan.Location = New System.Drawing.Point(13, 202)
+        Me.btnNhan.Margin = New System.Windows.Forms.Padding(4)
+        Me.btnNhan.Name = "btnNhan"
+        Me.btnNhan.Size = New System.Drawing.Size(64, 25)
+        Me.btnNhan.TabIndex = 3
+        Me.btnNhan.Text = "Nhận"
+        Me.btnNhan.TextAlign = System.Drawing.ContentAlignment.MiddleRight
+        Me.ToolTip1.SetToolTip(Me.btnNhan, "Ctrl+N")
+        Me.btnNhan.UseVisualStyleBackColor = True
+        '
+        'btnBoQua
+        '
+        Me.btnBoQua.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
+        Me.btnBoQua.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.btnBoQua.Image = CType(resources.GetObject("btnBoQua.Image"), System.Drawing.Image)
+        Me.btnBoQua.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.btnBoQua.Location = New System.Drawing.Point(78, 202)
+        Me.btnBoQua.Margin = New System.Windows.Forms.Padding(4)
+        Me.btnBoQua.Name = "btnBoQua"
+        Me.btnBoQua.Size = New System.Drawing.Size(64, 25)
+        Me.btnBoQua.TabIndex = 4
+        Me.btnBoQua.Text = "Bỏ qua"
+        Me.btnBoQua.TextAlign = System.Drawing.ContentAlignment.MiddleRight
+        Me.ToolTip1.SetToolTip(Me.btnBoQua, "Esc")
+        Me.btnBoQua.UseVisualStyleBackColor = True
+        '
+        'cboHinhThuc
+        '
+        Me.cboHinhThuc.aaAcceptNextControl = True
+        Me.cboHinhThuc.aaBorderLine = False
+        Me.cboHinhThuc.aaCodeWidth = 100
+        Me.cboHinhThuc.aaForeColorLabel = System.Drawing.Color.Black
+        Me.cboHinhThuc.aaLabel = "Ngân hàng"
+        Me.cboHinhThuc.aaLabelWidth = 100
+        Me.cboHinhThuc.aaMaxDropDownItems = 3
+        Me.cboHinhThuc.aaSelectIndex = -1
+        Me.cboHinhThuc.aaValueCode = CType("", Object)
+        Me.cboHinhThuc.aaValueName = CType("", Object)
+        Me.cboHinhThuc.aaVisibleAddNew = False
+        Me.cboHinhThuc.AutoSizeMode = System.Windows.Forms.AutoSizeMode.GrowAndShrink
+        Me.cboHinhThuc.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.cboHinhThuc.Location = New System.Drawing.Point(28, 64)
+        Me.cboHinhThuc.Name = "cboHinhThuc"
+        Me.cboHinhThuc.Size = New System.Drawing.Size(387, 24)
+        Me.cboHinhThuc.TabIndex = 2
+        '
+        'dtpDenNgay
+        '
+        Me.dtpDenNgay.aaAcceptNextControl = True
+        Me.dtpDenNgay.aaBorderLine = False
+        Me.dtpDenNgay.aaForeColorLabel = System.Drawing.Color.Black
+        Me.dtpDenNgay.aaLabel = "Đến ngày"
+        Me.dtpDenNgay.aaLabelWidth = 100
+        Me.dtpDenNgay.aaValue = New Date(1900, 1, 1, 0, 0, 0, 0)
+        Me.dtpDenNgay.AutoSizeMode = System.Windows.Forms.AutoSizeMode.GrowAndShrink
+        Me.dtpDenNgay.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.dtpDenNgay.Location = New System.Drawing.Point(28, 41)
+        Me.dtpDenNgay.Name = "dtpDenNgay"
+        Me.dtpDenNgay.Size = New System.Drawing.Size(217, 24)
+        Me.dtpDenNgay.TabIndex = 1
+        '
+        'dtpTuNgay
+        '
+        Me.dtpTuNgay.aaAcceptNextControl = True
+        Me.dtpTuNgay.aaBorderLine = False
+        Me.dtpTuNgay.aaForeColorLabel = System.Drawing.Color.Black
+        Me.dtpTuNgay.aaLabel = "Từ ngày"
+        Me.dtpTuNgay.aaLabelWidth = 100
+        Me.dtpTuNgay.aaValue = New Date(1900, 1, 1, 0, 0, 0, 0)
+        Me.dtpTuNgay.AutoSizeMode = System.Windows.Forms.AutoSizeMode.GrowAndShrink
+        Me.dtpTuNgay.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.dtpTuNgay.Location = New System.Drawing.Point(28, 18)
+        Me.dtpTuNgay.Name = "dtpTuNgay"
+        Me.dtpTuNgay.Size = New System.Drawing.Size(217, 24)
+        Me.dtpTuNgay.TabIndex = 0
+        '
+        'Label1
+        '
+        Me.Label1.AutoSize = True
+        Me.Label1.ForeColor = System.Drawing.Color.Red
+        Me.Label1.Location = New System.Drawing.Point(418, 68)
+        Me.Label1.Name = "Label1"
+        Me.Label1.Size = New System.Drawing.Size(13, 16)
+        Me.Label1.TabIndex = 11
+        Me.Label1.Text = "*"
+        '
+        'S10F_BELTEVIK_SoQuyTienNH
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(7.0!, 16.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.ClientSize = New System.Drawing.Size(451, 235)
+        Me.ControlBox = False
+        Me.Controls.Add(Me.Label1)
+        Me.Controls.Add(Me.cboHinhThuc)
+        Me.Controls.Add(Me.dtpDenNgay)
+        Me.Controls.Add(Me.dtpTuNgay)
+        Me.Controls.Add(Me.btnBoQua)
+        Me.Controls.Add(Me.btnNhan)
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.Name = "S10F_BELTEVIK_SoQuyTienNH"
+        Me.Text = "DIEU KIEN LOC SO QUY TIEN GUI NGAN HANG"
+        Me.Controls.SetChildIndex(Me.btnF1, 0)
+        Me.Controls.SetChildIndex(Me.btnF11, 0)
+        Me.Controls.SetChildIndex(Me.btnESC, 0)
+        Me.Controls.SetChildIndex(Me.btnNhan, 0)
+        Me.Controls.SetChildIndex(Me.btnBoQua, 0)
+        Me.Controls.SetChildIndex(Me.dtpTuNgay, 0)
+        Me.Controls.SetChildIndex(Me.dtpDenNgay, 0)
+        Me.Controls.SetChildIndex(Me.cboHinhThuc, 0)
+        Me.Controls.SetChildIndex(Me.Label1, 0)
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+
+    End Sub
+    Public WithEvents btnNhan As System.Windows.Forms.Button
+    Public WithEvents btnBoQua As System.Windows.Forms.Button
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents cboHinhThuc As sg_Controls.sg_ComboTwoCol
+    Friend WithEvents dtpDenNgay As sg_Controls.sg_DateTimePicker
+    Friend WithEvents dtpTuNgay As sg_Controls.sg_DateTimePicker
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+End Class
