@@ -128,11 +128,11 @@ Public Class S10F_BCDoanhSoNhaHang
                 tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(i), r, 1)
                 r = r + 1
             Next
-            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " + Format(dTuNgay, "dd/MM/yyyy") + " đến ngày: " + Format(dDenNgay, "dd/MM/yyyy"), 4, 0, , , False, False, 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.Center, 0, False)
+            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " + Format(dTuNgay, "dd/MM/yyyy") + " đến ngày: " + Format(dDenNgay, "dd/MM/yyyy"), 4, 0, , , False, False, 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Center, 0, False)
             If dtCompany.Rows.Count > 0 Then
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0).Item("CompanyName"), 0, 0, 0, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.Left, , True)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0).Item("CompanyAddress"), 1, 0, 1, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.Right, , True)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0).Item("Tel"), 2, 0, 2, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.Right, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0).Item("CompanyName"), 0, 0, 0, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Left, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0).Item("CompanyAddress"), 1, 0, 1, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Right, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0).Item("Tel"), 2, 0, 2, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Right, , True)
             End If
             ' The workbook is released before the Data folder is cleared. A failure to delete is
             ' ignored so that the export still counts as finished.

@@ -2,7 +2,7 @@ Imports sg_Controls.sg_Grid
 Imports sg_Sercurity.sg_Sercurity
 Public Class S10F_BCDoanhThuNhomTheoNam
 #Region "Biến toàn cục"
-    Dim sec As sg_Sercurity
+    Dim sec As sg_Sercurity.sg_Sercurity
     Dim dtFind As DataTable
     Dim fClose As Boolean = False
     Dim dtDuLieu As DataTable
@@ -17,7 +17,7 @@ Public Class S10F_BCDoanhThuNhomTheoNam
     Private Sub S10F_BCDoanhThuNhomTheoNam_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             ' dò font
-            sec = New sg_Sercurity(o:=o, strUser:=strUser, lg:=lg)
+            sec = New sg_Sercurity.sg_Sercurity(o:=o, strUser:=strUser, lg:=lg)
             sec.aaSet_Control(Me, lg)
             '=> phân quyền dữ liệu của form
             sec.aaSetPermission(Me)
@@ -42,11 +42,11 @@ Public Class S10F_BCDoanhThuNhomTheoNam
 #Region "Khởi tạo"
     Public Sub New()
         InitializeComponent()
-        sec = New sg_Sercurity
+        sec = New sg_Sercurity.sg_Sercurity
         lg = "v"
         o = New sys_ConData.sys_ConData
     End Sub
-    Public Sub New(ByVal objData As sys_ConData.sys_ConData, ByVal objSec As sg_Sercurity, ByVal strLang As String, ByVal User As String)
+    Public Sub New(ByVal objData As sys_ConData.sys_ConData, ByVal objSec As sg_Sercurity.sg_Sercurity, ByVal strLang As String, ByVal User As String)
         InitializeComponent()
         sec = objSec
         lg = strLang
@@ -100,13 +100,13 @@ Public Class S10F_BCDoanhThuNhomTheoNam
             Next
             ' Header rows 0 to 4 sit above the insertion point, so their positions stay fixed
             ' however many rows were inserted.
-            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ " & numNam01.Value.ToString & " đến " & numNam02.Value.ToString, 4, 0, , , , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.Right)
+            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ " & numNam01.Value.ToString & " đến " & numNam02.Value.ToString, 4, 0, , , , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Right)
             ' The company header rows 0 to 2 are filled only when company info returns at least
             ' one row.
             If dtCompany.Rows.Count > 0 Then
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0).Item("CompanyName"), 0, 0, 0, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.Left, , True)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0).Item("CompanyAddress"), 1, 0, 1, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.Center, , True)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0).Item("Tel"), 2, 0, 2, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.Center, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0).Item("CompanyName"), 0, 0, 0, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Left, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0).Item("CompanyAddress"), 1, 0, 1, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Center, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0).Item("Tel"), 2, 0, 2, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Center, , True)
             End If
             ' The workbook is released before the data folder is cleared. A failure while deleting
             ' those files is ignored so that it does not surface as an export error.

@@ -99,18 +99,18 @@ Public Class S10F_BCDoanhThuNhomTheoNgay
             For j = 0 To dtExcel.Rows.Count - 1
                 ' Column 0 gets a 1-based running number and the data row is written from column
                 ' 1, so the template columns must follow the result column order.
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, j + 1, row, 0, , , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.textRight)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(j), row, 1, , , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.textLeft)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, j + 1, row, 0, , , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Right)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(j), row, 1, , , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Left)
                 row += 1
             Next
 
             ' The header rows are fixed: company name, address and phone go to rows 0 to 2, and
             ' the date range to row 4.
-            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 4, 0, , , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.textCenter)
+            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 4, 0, , , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Center)
             If dtCompany.Rows.Count > 0 Then
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyName"), 0, 0, 0, , , , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.textLeft)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyAddress"), 1, 0, 1, , , , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.textLeft)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("Tel"), 2, 0, 2, , , , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.textLeft)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyName"), 0, 0, 0, , , , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Left)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyAddress"), 1, 0, 1, , , , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Left)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("Tel"), 2, 0, 2, , , , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Left)
             End If
             ' The catch block also releases the Excel objects, so a failure midway does not leave
             ' them held.
@@ -157,7 +157,7 @@ Public Class S10F_BCDoanhThuNhomTheoNgay
             dTuNgay = dtpTuNgay.aaValue
             dDenNgay = dtpDenNgay.aaValue
 
-            o.Add_NewCommand("S10S_BCDoanhThuNhomTheoNgay", sys_ConData.sys_ConData.cmdType.isStore)
+            o.Add_NewCommand("S10S_BCDoanhThuNhomTheoNgay", sys_ConData.sys_ConData.cmdType.StoredProcedure)
             o.Add_MyParametersCommand("@TuNgay", SqlDbType.NVarChar, sys_Utility.sys_Utility.DateForSQL(dTuNgay))
             o.Add_MyParametersCommand("@DenNgay", SqlDbType.NVarChar, sys_Utility.sys_Utility.DateForSQL(dDenNgay))
             Dim dt As DataTable = o.ExecCommand_ReturnTable(o.Get_NewCommand)

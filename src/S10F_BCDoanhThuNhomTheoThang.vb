@@ -108,13 +108,13 @@ Public Class S10F_BCDoanhThuNhomTheoThang
                 countRowExel += 1
             Next
             '----------Tu ngay den ngay ----------
-            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ " & numThang01.Value.ToString & "-" & numNam01.Value.ToString & " đến " & numThang02.Value.ToString & "-" & numNam02.Value.ToString, 4, , , , , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.Right)
+            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ " & numThang01.Value.ToString & "-" & numNam01.Value.ToString & " đến " & numThang02.Value.ToString & "-" & numNam02.Value.ToString, 4, , , , , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Right)
 
             ' The company header is written only when GetCompanyInfo returns at least one row.
             If dtCompany.Rows.Count > 0 Then
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyName"), 0, 0, 0, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.Left, , True)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyAddress"), 1, 0, 1, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.Center, , True)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("Tel"), 2, 0, 2, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.Center, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyName"), 0, 0, 0, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Left, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyAddress"), 1, 0, 1, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Center, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("Tel"), 2, 0, 2, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Center, , True)
             End If
 
             ' The workbook handles go through CreateTemplate_Destroy first. A failed delete of the
@@ -150,7 +150,7 @@ Public Class S10F_BCDoanhThuNhomTheoThang
 
     Private Function GetList() As DataTable
         Try
-            o.Add_NewCommand("S10S_BCDoanhThuNhomTheoThang", sys_ConData.sys_ConData.cmdType.Store)
+            o.Add_NewCommand("S10S_BCDoanhThuNhomTheoThang", sys_ConData.sys_ConData.cmdType.StoredProcedure)
             o.Add_MyParametersCommand("@TuThang", SqlDbType.Int, numThang01.Value)
             o.Add_MyParametersCommand("@TuNam", SqlDbType.Int, numNam01.Value)
             o.Add_MyParametersCommand("@DenThang", SqlDbType.Int, numThang02.Value)

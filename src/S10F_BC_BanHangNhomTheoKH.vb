@@ -119,14 +119,14 @@ Public Class S10F_BC_BanHangNhomTheoKH
             For i As Integer = 0 To dtExcel.Rows.Count - 1
                 ' Column 0 gets a running number from 1, and the record's fields start at column
                 ' 1.
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, CStr(i + 1), row, 0, , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.center, , , 1)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(i), row, 1, , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.center, , , 1)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, CStr(i + 1), row, 0, , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Center, , , 1)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(i), row, 1, , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Center, , , 1)
                 row = row + 1
             Next
 
 
             'Tieu de bao cao
-            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 4, 0, , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.right, , , 1)
+            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 4, 0, , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Right, , , 1)
 
             If dtCompany.Rows.Count > 0 Then
                 tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0).Item("CompanyName"), 0, 0, 0, , 1)

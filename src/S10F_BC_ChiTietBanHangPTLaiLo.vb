@@ -98,17 +98,17 @@ Public Class S10F_BC_ChiTietBanHangPTLaiLo
 
             For i = 0 To dtExcel.Rows.Count - 1
                 ' Column 0 gets a 1-based sequence number, and the data row fills from column 1.
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, (i + 1).ToString(), row_start, 0, -1, -1, False, False, 10, isTextAlign.TextAlignLeft)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, (i + 1).ToString(), row_start, 0, -1, -1, False, False, 10, isTextAlign.TextAlign_Left)
                 tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(i), row_start, 1)
 
                 row_start += 1
             Next
-            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 4, 0, , , , , 10, isTextAlign.TextAlignRight)
+            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 4, 0, , , , , 10, isTextAlign.TextAlign_Right)
             'Xuat tieu de cho bao cao
             If dtCompany.Rows.Count > 0 Then
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0).Item("CompanyName"), 0, 0, 0, 1, , , , isTextAlign.TextAlignLeft, , True)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0).Item("CompanyAddress"), 1, 0, 1, 1, , , , isTextAlign.TextAlignCenter, , True)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0).Item("Tel"), 2, 0, 2, 1, , , , isTextAlign.TextAlignCenter, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0).Item("CompanyName"), 0, 0, 0, 1, , , , isTextAlign.TextAlign_Left, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0).Item("CompanyAddress"), 1, 0, 1, 1, , , , isTextAlign.TextAlign_Center, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0).Item("Tel"), 2, 0, 2, 1, , , , isTextAlign.TextAlign_Center, , True)
             End If
             '3. Lưu file và thoát
             tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)

@@ -116,11 +116,11 @@ Public Class S10F_BC_ChiTietHangBanKhongGiaVon
                 tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(i), iRow, 1)
                 iRow += 1
             Next i
-            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") + " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 4, 0, , , False, False, 10, (sys_ExportExcel.sys_ExportExcel.isTextAlign.HorizontalCenter))
+            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") + " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 4, 0, , , False, False, 10, (sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Center))
             If dtCompany.Rows.Count > 0 Then
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyName"), 0, 0, , 1, , , , (sys_ExportExcel.sys_ExportExcel.isTextAlign.HorizontalLeft))
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyAddress"), 1, 0, 1, 1, , , , (sys_ExportExcel.sys_ExportExcel.isTextAlign.HorizontalCenter))
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("Tel"), 2, 0, 2, 1, , , , (sys_ExportExcel.sys_ExportExcel.isTextAlign.HorizontalCenter))
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyName"), 0, 0, , 1, , , , (sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Left))
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyAddress"), 1, 0, 1, 1, , , , (sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Center))
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("Tel"), 2, 0, 2, 1, , , , (sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Center))
             End If
             ' Excel is released before the Data folder is cleared. A failure to delete those files
             ' is ignored, so the export still succeeds.

@@ -184,8 +184,8 @@ Public Class S10F_BC_CongNoPhaiThuChiTiet
             If dtCompany.Rows.Count > 0 Then
                 'Xuat ten cong ty
                 tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyName"), 0, 0, 0, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.xlTextTenCty, , True)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyAddress"), 1, 0, 1, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.xlTextNone, , True)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("Tel"), 2, 0, 2, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.xlTextNone, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyAddress"), 1, 0, 1, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_General, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("Tel"), 2, 0, 2, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_General, , True)
             End If
 
             ' The workbook is released before the Data folder is emptied, and an error during the
@@ -245,7 +245,7 @@ Public Class S10F_BC_CongNoPhaiThuChiTiet
     Private Function GetList() As DataTable
         Dim dt As DataTable
         Try
-            o.Add_NewCommand("S10S_BC_CongNoPhaiThuChiTiet", sys_ConData.sys_ConData.cmdType.StoreProcedure)
+            o.Add_NewCommand("S10S_BC_CongNoPhaiThuChiTiet", sys_ConData.sys_ConData.cmdType.StoredProcedure)
             ' The dates are sent as text formatted by DateForSQL, not as SQL date values.
             o.Add_MyParametersCommand("@TuNgay", SqlDbType.NVarChar, DateForSQL(dTuNgay))
             o.Add_MyParametersCommand("@DenNgay", SqlDbType.NVarChar, DateForSQL(dDenNgay))

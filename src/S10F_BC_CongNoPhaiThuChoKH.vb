@@ -91,7 +91,7 @@ Public Class S10F_BC_CongNoPhaiThuChoKH
             ' rest are inserted. For example, 10 records means 8 new rows inserted from row 8.
             i = 7
             If dtExcel.Rows.Count > 2 Then
-                tmp.InsertRow(oExcel:=oExcel, wBook:=wBook, wSheets:=wSheets, Index:=i + 1, Count:=dtExcel.Rows.Count - 2, StartRow:=1)
+                tmp.InsertRow(oExcel:=oExcel, wBook:=wBook, wSheets:=wSheets, RowIndex:=i + 1, iRowCopy:=dtExcel.Rows.Count - 2, iRowStart:=1)
             End If
             For j = 0 To dtExcel.Rows.Count - 1
                 ' Column 0 holds the running number starting at 1. The record's fields start at

@@ -163,7 +163,7 @@ Public Class S10F_BC_CongNoPhaiThuTheoNhomKH
     End Sub
     Private Function GetList() As DataTable
         Try
-            o.Add_NewCommand("S10S_BC_CongNoPhaiThuTheoNhomKH", sys_ConData.sys_ConData.cmdType.Store)
+            o.Add_NewCommand("S10S_BC_CongNoPhaiThuTheoNhomKH", sys_ConData.sys_ConData.cmdType.StoredProcedure)
             o.Add_MyParametersCommand("@TuNgay", SqlDbType.NVarChar, DateForSQL(dTuNgay))
             o.Add_MyParametersCommand("@DenNgay", SqlDbType.NVarChar, DateForSQL(dDenNgay))
             o.Add_MyParametersCommand("@MaKH", SqlDbType.NVarChar, strMaKH)

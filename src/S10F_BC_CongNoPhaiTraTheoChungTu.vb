@@ -139,7 +139,7 @@ Public Class S10F_BC_CongNoPhaiTraTheoChungTu
     ''' </summary>
     Private Function GetList(ByVal TypeBC As Integer) As DataTable
         Try
-            o.Add_NewCommand("S10S_BC_CongNoPhaiTra_TheoChungTu", sys_ConData.sys_ConData.cmdType.SP)
+            o.Add_NewCommand("S10S_BC_CongNoPhaiTra_TheoChungTu", sys_ConData.sys_ConData.cmdType.StoredProcedure)
             ' Dates are sent as text in the form DateForSQL produces, not as date parameters.
             o.Add_MyParametersCommand("@TuNgay", SqlDbType.NVarChar, DateForSQL(dTuNgay))
             o.Add_MyParametersCommand("@DenNgay", SqlDbType.NVarChar, DateForSQL(dDenNgay))

@@ -45,7 +45,7 @@ Public Class S10F_BC_CongNoPhaiTraTheoNhomNCC
         lg = "v"
         o = New sys_ConData.sys_ConData
 
-        Me.aaEventFinding = New S10F_BELTEVIK_CongNoPhaiTraTheoNhomNCC(Me.o, Me.sec, Me.lg)
+        Me.aaEventFinding = New S10F_BELTEVIK_CongNoPhaiTraTheoNhomNCC(o, Me.sec, lg)
         ' The filter dialog is modal and runs inside the constructor. Its event sets fClose or
         ' loads the data before Load runs.
         Me.aaEventFinding.ShowDialog()
@@ -57,7 +57,7 @@ Public Class S10F_BC_CongNoPhaiTraTheoNhomNCC
         o = objData
         strUser = User
 
-        Me.aaEventFinding = New S10F_BELTEVIK_CongNoPhaiTraTheoNhomNCC(Me.o, Me.sec, Me.lg)
+        Me.aaEventFinding = New S10F_BELTEVIK_CongNoPhaiTraTheoNhomNCC(o, Me.sec, lg)
         Me.aaEventFinding.ShowDialog()
     End Sub
     Private Sub MyFrom_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
@@ -94,18 +94,18 @@ Public Class S10F_BC_CongNoPhaiTraTheoNhomNCC
             For i = 0 To dtExcel.Rows.Count - 1
                 ' Column 0 holds a 1-based serial number, and the record's fields start at column
                 ' 1.
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, (i + 1).ToString, tRow, 0, tRow, 0, , , 10, isTextAlign.isNone)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(i), tRow, 1, tRow, 1, , , 10, isTextAlign.isNone)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, (i + 1).ToString, tRow, 0, tRow, 0, , , 10, isTextAlign.TextAlign_General)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(i), tRow, 1, tRow, 1, , , 10, isTextAlign.TextAlign_General)
                 tRow += 1
             Next
             ' Sheet rows 0 to 2 hold the company lines and row 4 holds the date range. These cells
             ' lie above the data block, so the inserted rows do not shift them.
-            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 4, 0, , , , , 10, isTextAlign.isCenter)
+            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 4, 0, , , , , 10, isTextAlign.TextAlign_Center)
 
             If dtCompany.Rows.Count > 0 Then
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyName"), 0, 0, , , , 10, isTextAlign.isCenter, , True)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyAddress"), 1, 0, 1, , , , 10, isTextAlign.isCenter, , True)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("Tel"), 2, 0, 2, , , , 10, isTextAlign.isCenter, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyName"), 0, 0, , , , 10, isTextAlign.TextAlign_Center, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyAddress"), 1, 0, 1, , , , 10, isTextAlign.TextAlign_Center, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("Tel"), 2, 0, 2, , , , 10, isTextAlign.TextAlign_Center, , True)
             End If
 
             ' Excel is released before the Data folder is emptied. A failure to delete is ignored,
@@ -150,7 +150,7 @@ Public Class S10F_BC_CongNoPhaiTraTheoNhomNCC
     Private Sub btnF6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Assigning the WithEvents field moves the handler to the new dialog. Because it is
         ' modeless, each new search arrives through the same event while this form stays open.
-        aaEventFinding = New S10F_BELTEVIK_CongNoPhaiTraTheoNhomNCC(2, Me.o, Me.sec, Me.lg)
+        aaEventFinding = New S10F_BELTEVIK_CongNoPhaiTraTheoNhomNCC(2, o, Me.sec, lg)
         aaEventFinding.Show()
     End Sub
     Dim dtDuLieu As DataTable
@@ -161,7 +161,7 @@ Public Class S10F_BC_CongNoPhaiTraTheoNhomNCC
             o.Add_MyParametersCommand("@DenNgay", SqlDbType.NVarChar, sys_Utility.DateForSQL(dDenNgay))
             o.Add_MyParametersCommand("@MaKH", SqlDbType.NVarChar, strMaKH)
             o.Add_MyParametersCommand("@NhomKH", SqlDbType.NVarChar, strNhomKH)
-            o.Add_MyParametersCommand("@lang", SqlDbType.NVarChar, Me.lg)
+            o.Add_MyParametersCommand("@lang", SqlDbType.NVarChar, lg)
             Dim dt As DataTable = o.ExecCommand_ReturnTable(o.Get_NewCommand())
             Return dt
         Catch ex As Exception
@@ -297,7 +297,7 @@ Public Class S10F_BC_CongNoPhaiTraTheoNhomNCC
             ds.Tables.Add(dtParam)
             ds.Tables.Add(dtThamSo)
 
-            Dim frm As New POSReport.frmReport(ds, "S10F_BC_CongNoPhaiTraTheoNhomNCC", Me.o, Me.lg)
+            Dim frm As New POSReport.frmReport(ds, "S10F_BC_CongNoPhaiTraTheoNhomNCC", o, lg)
             frm.Show()
         Catch ex As Exception
             MsgBox("Lỗi:" & ex.Message, , "Thong Bao")
@@ -309,7 +309,7 @@ Public Class S10F_BC_CongNoPhaiTraTheoNhomNCC
             If g Is Nothing Then Exit Sub
             ' Group subtotal rows have no supplier code, so double-clicking them does nothing.
             If g.Rows(g.Row).IsNode Then Exit Sub
-            Dim f As New S10F_BC_CongNoPhaiTraChiTiet(Me.o, Me.sec, Me.lg, Me.strUser, CStr(g.Item(g.Row, "MaKH")), dTuNgay, dDenNgay)
+            Dim f As New S10F_BC_CongNoPhaiTraChiTiet(o, Me.sec, lg, strUser, CStr(g.Item(g.Row, "MaKH")), dTuNgay, dDenNgay)
             CheckFormIsLoad(f)
         Catch ex As Exception
             MessageBox.Show("Lỗi:" & ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Information)

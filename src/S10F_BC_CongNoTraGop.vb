@@ -174,7 +174,7 @@ Public Class S10F_BC_CongNoTraGop
     Private Function GetList() As DataTable
         Try
             ' The dates are passed as NVarChar text produced by DateForSQL.
-            o.Add_NewCommand("S10S_BC_CongNoTraGop", cmdType.StoredProcedures)
+            o.Add_NewCommand("S10S_BC_CongNoTraGop", cmdType.StoredProcedure)
             o.Add_MyParametersCommand("@TuNgay", SqlDbType.NVarChar, DateForSQL(dTuNgay))
             o.Add_MyParametersCommand("@DenNgay", SqlDbType.NVarChar, DateForSQL(dDenNgay))
             o.Add_MyParametersCommand("@MaKH", SqlDbType.NVarChar, strMaKH)
@@ -222,7 +222,7 @@ Public Class S10F_BC_CongNoTraGop
             Next
 
         Catch ex As Exception
-            MsgBox("Không lấy được định dạng lưới." & vbCrLf & ex.Message, Style:=MsgBoxStyle.OkOnly, Title:="Thong Bao")
+            MsgBox("Không lấy được định dạng lưới." & vbCrLf & ex.Message, Buttons:=MsgBoxStyle.OkOnly, Title:="Thong Bao")
         End Try
 
     End Sub

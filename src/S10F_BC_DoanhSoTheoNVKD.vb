@@ -106,15 +106,15 @@ Public Class S10F_BC_DoanhSoTheoNVKD
             End If
             For i = 0 To dtExcel.Rows.Count - 1
                 ' Column 0 gets a running number starting at 1; the DataRow fills from column 1.
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, (i + 1).ToString, iRow, 0, -1, -1, False, False, 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.Left, 0, False, 1)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(i), iRow, 1, -1, -1, False, False, 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.Left, 0, False, 1)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, (i + 1).ToString, iRow, 0, -1, -1, False, False, 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Left, 0, False, 1)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(i), iRow, 1, -1, -1, False, False, 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Left, 0, False, 1)
                 iRow = iRow + 1
             Next
-            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 4, 0, -1, -1, False, False, 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.Right, 0, False, 1)
+            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 4, 0, -1, -1, False, False, 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Right, 0, False, 1)
             If dtCompany.Rows.Count > 0 Then
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyName"), 0, 0, 0, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.Left, , True)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyAddress"), 1, 0, 1, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.Center, , True)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("Tel"), 2, 0, 2, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.Center, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyName"), 0, 0, 0, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Left, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyAddress"), 1, 0, 1, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Center, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("Tel"), 2, 0, 2, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Center, , True)
             End If
             ' The workbook is closed before the Data folder is emptied.
             tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)

@@ -161,7 +161,7 @@ Public Class S10F_BC_NhatKyMuaHang
 #Region "Add dl vao Luoi"
     Private Function GetList() As DataTable
         Try
-            o.Add_NewCommand("S10S_BC_NhatKyMuaHang", sys_ConData.sys_ConData.cmdType.sp)
+            o.Add_NewCommand("S10S_BC_NhatKyMuaHang", sys_ConData.sys_ConData.cmdType.StoredProcedure)
             o.Add_MyParametersCommand("@TuNgay", SqlDbType.NVarChar, sys_Utility.DateForSQL(dTuNgay))
             o.Add_MyParametersCommand("@DenNgay", SqlDbType.NVarChar, sys_Utility.DateForSQL(dDenNgay))
             o.Add_MyParametersCommand("@MaKH", SqlDbType.NVarChar, strMaKH)

@@ -97,15 +97,15 @@ Public Class S10F_BC_SoChiTietHangHoa
 
             For i = 0 To dtExcel.Rows.Count - 1 Step 1
                 ' Column 0 gets a 1-based sequence number, and the row's fields start at column 1.
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, CStr(i + 1), Rowindex, 0, isNhayDoiMau:=False, SetRowHeight:=False, iFont:=10, align:=isTextAlign.taCenter, autoROWHEIGHT:=False, newFormat:=True)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(i), Rowindex, 1, isNhayDoiMau:=False, SetRowHeight:=False, iFont:=10, align:=isTextAlign.taLeft, autoROWHEIGHT:=False, newFormat:=True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, CStr(i + 1), Rowindex, 0, isNhayDoiMau:=False, SetRowHeight:=False, iFont:=10, isTextAlign:=isTextAlign.TextAlign_Center, autoROWHEIGHT:=False, newFormat:=True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(i), Rowindex, 1, isNhayDoiMau:=False, SetRowHeight:=False, iFont:=10, isTextAlign:=isTextAlign.TextAlign_Left, autoROWHEIGHT:=False, newFormat:=True)
                 Rowindex += 1
             Next
-            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 4, 0, isNhayDoiMau:=False, SetRowHeight:=False, iFont:=10, align:=isTextAlign.taRight, autoROWHEIGHT:=False, newFormat:=True)
+            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 4, 0, isNhayDoiMau:=False, SetRowHeight:=False, iFont:=10, isTextAlign:=isTextAlign.TextAlign_Right, autoROWHEIGHT:=False, newFormat:=True)
             If dtCompany.Rows.Count > 0 Then
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyName"), 0, 0, isNhayDoiMau:=False, SetRowHeight:=False, iFont:=11, align:=isTextAlign.taLeft, autoROWHEIGHT:=False, newFormat:=True)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyAddress"), 1, 0, isNhayDoiMau:=True, SetRowHeight:=False, iFont:=11, align:=isTextAlign.taLeft, autoROWHEIGHT:=False, newFormat:=True)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("Tel"), 2, 0, isNhayDoiMau:=True, SetRowHeight:=False, iFont:=11, align:=isTextAlign.taLeft, autoROWHEIGHT:=False, newFormat:=True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyName"), 0, 0, isNhayDoiMau:=False, SetRowHeight:=False, iFont:=11, isTextAlign:=isTextAlign.TextAlign_Left, autoROWHEIGHT:=False, newFormat:=True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyAddress"), 1, 0, isNhayDoiMau:=True, SetRowHeight:=False, iFont:=11, isTextAlign:=isTextAlign.TextAlign_Left, autoROWHEIGHT:=False, newFormat:=True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("Tel"), 2, 0, isNhayDoiMau:=True, SetRowHeight:=False, iFont:=11, isTextAlign:=isTextAlign.TextAlign_Left, autoROWHEIGHT:=False, newFormat:=True)
             End If
             tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
             ' The working copies in the Data folder are removed after export. A failure here is

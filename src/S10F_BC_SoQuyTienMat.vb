@@ -80,6 +80,7 @@ Public Class S10F_BC_SoQuyTienMat
             strFile = Application.StartupPath & "\BaoCao\Excels\Data\" & Me.GetType.Name & ".xls"
             strTemplate = Application.StartupPath & "\BaoCao\Excels\" & Me.GetType.Name & ".xls"
             tmp = New sys_ExportExcel.sys_ExportExcel(FormatNumExcel, FormatDate, True)
+            oExcel = New Excel.Application
             tmp.CreateTemplate(strFile, strTemplate, oExcel, wBook, wSheets)
             Dim c1 As Integer = 0
             c1 = 8
@@ -89,20 +90,20 @@ Public Class S10F_BC_SoQuyTienMat
             For j As Integer = 0 To dtExcel.Rows.Count - 1 Step 1
                 ' Column 0 gets a 1-based running number and the data row is written from column
                 ' 1.
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, (j + 1).ToString(), c1, 0, , , , , 10, isTextAlign.TextAlignCenter)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(j), c1, 1, , , , , 10, isTextAlign.TextAlignCenter)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, (j + 1).ToString(), c1, 0, , , , , 10, isTextAlign.TextAlign_Center)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(j), c1, 1, , , , , 10, isTextAlign.TextAlign_Center)
                 c1 = c1 + 1
             Next
 
 
             ' Fixed template cells hold the date range and the opening balance. The template must
             ' keep these positions.
-            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 4, 0, , , , , 10, isTextAlign.TextAlignRight)
-            tmp.XuatDuLieu(oExcel, wBook, wSheets, txtTienDK.aaText, 5, 8, , , , , 10, isTextAlign.TextAlignRight)
+            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 4, 0, , , , , 10, isTextAlign.TextAlign_Right)
+            tmp.XuatDuLieu(oExcel, wBook, wSheets, txtTienDK.aaText, 5, 8, , , , , 10, isTextAlign.TextAlign_Right)
 
             If dtCompany.Rows.Count > 0 Then
                 tmp.XuatDuLieu(oExcel, wBook, wSheets, _
-                                 dtCompany.Rows(0)("CompanyName"), 0, 0, 0, 1, , , , isTextAlign.TextAlignCenter, , True)
+                                 dtCompany.Rows(0)("CompanyName"), 0, 0, 0, 1, , , , isTextAlign.TextAlign_Center, , True)
                 tmp.XuatDuLieu(oExcel, wBook, wSheets, _
                              dtCompany.Rows(0)("CompanyAddress"), 1, 0, 1, 1, , , , isTextAlign.TextAlignJustify, , True)
                 tmp.XuatDuLieu(oExcel, wBook, wSheets, _

@@ -88,6 +88,7 @@ Public Class S10F_BC_SoQuyTienNH
             strTemplate = Application.StartupPath & "\BaoCao\Excels\S10F_BC_SoQuyTienNH.xls"
 
             tmp = New sys_ExportExcel.sys_ExportExcel(FormatNumExcel, FormatDate)
+            oExcel = New Excel.Application
             tmp.CreateTemplate(strFile, strTemplate, oExcel, wBook, wSheets)
 
             Dim i, iCurentRow As Integer
@@ -102,19 +103,19 @@ Public Class S10F_BC_SoQuyTienNH
             End If
             For i = 0 To dtExcel.Rows.Count - 1
                 ' Column 0 gets a 1-based line number; the row's fields start at column 1.
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, (i + 1).ToString(), iCurentRow, 0, , , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.Left)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(i), iCurentRow, 1, , , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.Left)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, (i + 1).ToString(), iCurentRow, 0, , , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Left)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(i), iCurentRow, 1, , , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Left)
 
                 iCurentRow = iCurentRow + 1
             Next
 
-            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Ngân hàng: " & strTenHinhThuc, 4, 0, , , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.Right)
-            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 5, 0, , , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.Right)
+            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Ngân hàng: " & strTenHinhThuc, 4, 0, , , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Right)
+            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 5, 0, , , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Right)
 
             If dtCompany.Rows.Count > 0 Then
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyName"), 0, 0, 0, 1, , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.Left)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyAddress"), 1, 0, 1, 1, , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.Center)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("Tel"), 2, 0, 2, 1, , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.Center)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyName"), 0, 0, 0, 1, , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Left)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyAddress"), 1, 0, 1, 1, , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Center)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("Tel"), 2, 0, 2, 1, , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Center)
 
             End If
             ' Excel is released before the Data folder is emptied so its files are no longer held

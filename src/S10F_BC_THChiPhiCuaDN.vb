@@ -176,7 +176,7 @@ Public Class S10F_BC_THChiPhiCuaDN
 
     Private Function GetList() As DataTable
         Try
-            o.Add_NewCommand("S10S_BC_THChiPhiCuaDN", sys_ConData.sys_ConData.cmdType.Store_Procedure)
+            o.Add_NewCommand("S10S_BC_THChiPhiCuaDN", sys_ConData.sys_ConData.cmdType.StoredProcedure)
             ' Dates are passed as text through DateForSQL, not as SQL dates.
             o.Add_MyParametersCommand("@TuNgay", SqlDbType.NVarChar, DateForSQL(dTuNgay))
             o.Add_MyParametersCommand("@DenNgay", SqlDbType.NVarChar, DateForSQL(dDenNgay))

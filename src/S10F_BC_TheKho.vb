@@ -117,10 +117,10 @@ Public Class S10F_BC_TheKho
             dtHangHoa = GetInfoHangHoa(strMaHang)
             dtKho = GetInfoKhoHang(strMaKho)
             If dtKho.Rows.Count > 0 Then
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, "Kho hàng: " & dtKho.Rows(0).Item("TenKho"), 4, 0, , , , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.align_right)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, "Kho hàng: " & dtKho.Rows(0).Item("TenKho"), 4, 0, , , , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Right)
             End If
-            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Hàng hóa: " & dtHangHoa.Rows(0).Item("TenHang"), 5, 0, , , , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.align_right)
-            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 6, 0, , , , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.align_right)
+            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Hàng hóa: " & dtHangHoa.Rows(0).Item("TenHang"), 5, 0, , , , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Right)
+            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 6, 0, , , , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Right)
 
             If dtCompany.Rows.Count > 0 Then
                 tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyName"), 0, 0, 0, 1)
@@ -349,6 +349,7 @@ Public Class S10F_BC_TheKho
                 CheckFormIsLoad(frm)
             ElseIf g(g.Row, "LoaiCT").ToString.ToLower = "HDBLe".ToLower Then
                 Dim frm As New S04_BanHang.S04F_ChiTietHoaDonBan(CStr(g(g.Row, "ID1")), o, sec, lg, strUser)
+                CheckFormIsLoad(frm)
             ElseIf g(g.Row, "LoaiCT").ToString.ToLower = "HDMH".ToLower Then
                 Dim frm As New S03_MuaHang.S03F_HoaDonMuaHang(CStr(g(g.Row, "ID1")), o, sec, lg, strUser)
                 CheckFormIsLoad(frm)

@@ -96,13 +96,13 @@ Public Class S10F_BC_TinhHinhTH_DonHangMua
             For i = 0 To dtExcel.Rows.Count - 1
                 ' Column 0 gets a running number starting at 1; the record's fields fill the row
                 ' from column 1.
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, i + 1, nRowFrom, 0, , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.Center, 0)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(i), nRowFrom, 1, , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.Left, 0)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, i + 1, nRowFrom, 0, , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Center, 0)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(i), nRowFrom, 1, , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Left, 0)
                 nRowFrom = nRowFrom + 1
             Next
             ' Row 4 is above the inserted rows, so the date header keeps its position whatever the
             ' row count.
-            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 4, 0, , , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.Right, 0)
+            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 4, 0, , , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Right, 0)
 
             If dtCompany.Rows.Count > 0 Then
                 tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyName"), 0, 0, 0, 1, , , , , 6)

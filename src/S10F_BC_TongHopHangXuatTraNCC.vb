@@ -126,25 +126,25 @@ Public Class S10F_BC_TongHopHangXuatTraNCC
             For i As Integer = 0 To dtExcel.Rows.Count - 1
                 ' Column 0 gets the running number 1, 2, 3…; the row's own values start at column
                 ' 1.
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, (i + 1).ToString, iRowStart, 0, -1, -1, False, False, 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.General, 0, False, 1)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(i), iRowStart, 1, -1, -1, False, False, 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.General, 0, False, 1)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, (i + 1).ToString, iRowStart, 0, -1, -1, False, False, 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_General, 0, False, 1)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(i), iRowStart, 1, -1, -1, False, False, 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_General, 0, False, 1)
                 iRowStart = iRowStart + 1
             Next
 
             'In ra cac thong tin: Tu ngay, den ngay
-            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 4, 0, -1, -1, False, False, 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.Center, 0, False, 1)
+            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 4, 0, -1, -1, False, False, 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Center, 0, False, 1)
 
             If dtCompany.Rows.Count > 0 Then
                 ' Sheet rows 0 to 2 hold the company name, address and phone. Sheet row 4 holds
                 ' the date range.
                 tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0).Item("CompanyName"), 0, 0, _
-                   0, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.General, , True)
+                   0, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_General, , True)
 
                 tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0).Item("CompanyAddress"), 1, 0, _
-                              1, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.Left, , True)
+                              1, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Left, , True)
 
                 tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0).Item("Tel"), 2, 0, _
-                              2, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.Left, , True)
+                              2, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Left, , True)
 
             End If
 

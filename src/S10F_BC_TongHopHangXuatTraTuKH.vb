@@ -107,8 +107,8 @@ Public Class S10F_BC_TongHopHangXuatTraTuKH
 
             ' The filled workbook is written under Data and built from the template one folder up;
             ' the Data folder is emptied at the end of each export.
-            strFile = Application.StartupPath & "\BaoCao\Excels\Data\S10F_BC_TraMon.xls"
-            strTemplate = Application.StartupPath & "\BaoCao\Excels\S10F_BC_TraMon.xls"
+            strFile = Application.StartupPath & "\BaoCao\Excels\Data\S10F_BC_TongHopHangXuatTraTuKH.xls"
+            strTemplate = Application.StartupPath & "\BaoCao\Excels\S10F_BC_TongHopHangXuatTraTuKH.xls"
 
             '' Khoi tao doi tuong su dung xuat Excel
             tmp = New sys_ExportExcel.sys_ExportExcel(FormatNumExcel, FormatDate, True)
@@ -134,27 +134,27 @@ Public Class S10F_BC_TongHopHangXuatTraTuKH
 
             For i = 0 To dtExcel.Rows.Count - 1
                 '' STT
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, (i + 1).ToString, CurRow, 0, , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.Left)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, (i + 1).ToString, CurRow, 0, , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Left)
 
                 '' Noi Dung San Pham
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(i), CurRow, 1, , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.Left)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(i), CurRow, 1, , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Left)
 
                 CurRow = CurRow + 1
             Next
 
             '' Dua du lieu ngay thang nam vao file excel
-            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 4, 0, , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.Right)
+            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Format(dDenNgay, "dd/MM/yyyy"), 4, 0, , , , , 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Right)
 
             '' Thông tin công ty
             If dtCompany.Rows.Count > 0 Then
                 'Ten Cong Ty
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyName"), 0, 0, 0, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.Left, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyName"), 0, 0, 0, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Left, , True)
 
                 'Dia chi
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyAddress"), 1, 0, 1, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.Center, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyAddress"), 1, 0, 1, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Center, , True)
 
                 'Tel
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("Tel"), 2, 0, 2, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.Center, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("Tel"), 2, 0, 2, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Center, , True)
             End If
 
             '' Giai phong file excel
@@ -395,7 +395,7 @@ Public Class S10F_BC_TongHopHangXuatTraTuKH
             DataSet.Tables.Add(dataFind)
             DataSet.Tables.Add(thamsoTB)
             'Khai bao bien cho bao cao
-            Dim viewBaoCao As New POSReport.frmReport(DataSet, "S10F_BELTEVIK_TongHopHangXuatTraTuKH", o, lg)
+            Dim viewBaoCao As New POSReport.frmReport(DataSet, "S10F_BC_TongHopHangXuatTraTuKH", o, lg)
             viewBaoCao.Show()
         Catch ex As Exception
             MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")

@@ -83,6 +83,8 @@ Public Class S10F_BC_TraMon
             Me.Cursor = Cursors.WaitCursor
             strFile = Application.StartupPath & "\BaoCao\Excels\Data\S10F_BC_TraMon.xls"
             strTemplate = Application.StartupPath & "\BaoCao\Excels\S10F_BC_TraMon.xls"
+            tmp = New sys_ExportExcel.sys_ExportExcel(FormatNumExcel, FormatDate, True)
+            oExcel = New Excel.Application
             t = 0
             tmp.CreateTemplate(strFile, strTemplate, oExcel, wBook, wSheets)
 
@@ -104,11 +106,11 @@ Public Class S10F_BC_TraMon
                 tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(i), t, 1)
                 t += 1
             Next
-            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " + Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " + Format(dDenNgay, "dd/MM/yyyy"), 4, 0, , , , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.Center)
+            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " + Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " + Format(dDenNgay, "dd/MM/yyyy"), 4, 0, , , , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Center)
             If dtCompany.Rows.Count > 0 Then
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyName"), 0, 0, 0, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.Left, , True)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyAddress"), 1, 0, 1, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.Right, , True)
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("Tel"), 2, 0, 2, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.Right, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyName"), 0, 0, 0, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Left, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("CompanyAddress"), 1, 0, 1, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Right, , True)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtCompany.Rows(0)("Tel"), 2, 0, 2, 1, , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Right, , True)
             End If
 
             tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)

@@ -111,10 +111,10 @@ Public Class S10F_ExportChiTietBanHang
             ' for the rest. For 10 lines, 8 rows are added and data fills rows 5 to 14.
             If dtExcel.Rows.Count > 2 Then tmp.InsertRow(oExcel, wBook, wSheets, i + 1, dtExcel.Rows.Count - 2, 1)
             For R = 0 To dtExcel.Rows.Count - 1
-                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(R), i, 0, -1, -1, False, False, 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextCenter, 0, False, 1)
+                tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(R), i, 0, -1, -1, False, False, 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Center, 0, False, 1)
                 i += 1
             Next
-            tmp.XuatDuLieu(oExcel, wBook, wSheets, "", 0, 8, -1, -1, False, False, 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextRight, 0, True, 1)
+            tmp.XuatDuLieu(oExcel, wBook, wSheets, "", 0, 8, -1, -1, False, False, 10, sys_ExportExcel.sys_ExportExcel.isTextAlign.TextAlign_Right, 0, True, 1)
             tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
             Try
                 ' Runs after the workbook is released; failures are ignored so the export still

@@ -81,7 +81,7 @@ Public Class S10F_NhacNhoSinhNhat
 
     Private Function GetData(ByVal TuNgay As Date, ByVal DenNgay As Date) As DataTable
         Try
-            o.Add_NewCommand("S10S_SinhNhatTrongThang", sys_ConData.sys_ConData.cmdType.StoreProcedure)
+            o.Add_NewCommand("S10S_SinhNhatTrongThang", sys_ConData.sys_ConData.cmdType.StoredProcedure)
             ' Dates are passed to the procedure as text from DateForSQL, not as date parameters.
             o.Add_MyParametersCommand("@TuNgay", SqlDbType.NVarChar, sys_Utility.sys_Utility.DateForSQL(TuNgay))
             o.Add_MyParametersCommand("@DenNgay", SqlDbType.NVarChar, sys_Utility.sys_Utility.DateForSQL(DenNgay))

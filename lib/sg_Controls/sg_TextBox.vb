@@ -1,0 +1,108 @@
+Namespace sg_Controls
+    ''' <summary>Nhãn + ô nhập; aaText là nội dung ô nhập.</summary>
+    Public Class sg_TextBox
+        Inherits UserControl
+
+        Private lbl As New Label
+        Private txt As New TextBox
+
+        Public Property aaAcceptNextControl As Boolean
+        Public Property aaBorderLine As Boolean
+        Public Property aaCustomFormat As String
+        Public Property aaDecimalPoint As Boolean
+        Public Property aaFormatThousands As Boolean
+        Public Property aaLabelSize As Integer
+        Public Property aaOnlyNumber As Boolean
+        Public Property aaSelectAllFocus As Boolean
+
+        Public Sub New()
+            txt.Dock = DockStyle.Fill
+            lbl.Dock = DockStyle.Left
+            lbl.TextAlign = ContentAlignment.MiddleLeft
+            lbl.Width = 100
+            Me.Controls.Add(txt)
+            Me.Controls.Add(lbl)
+        End Sub
+
+        Public Property aaText() As String
+            Get
+                Return txt.Text
+            End Get
+            Set(ByVal value As String)
+                txt.Text = value
+            End Set
+        End Property
+
+        Public Property aaLabel() As String
+            Get
+                Return lbl.Text
+            End Get
+            Set(ByVal value As String)
+                lbl.Text = value
+            End Set
+        End Property
+
+        Public Property aaLabelWidth() As Integer
+            Get
+                Return lbl.Width
+            End Get
+            Set(ByVal value As Integer)
+                lbl.Width = value
+            End Set
+        End Property
+
+        Public Property aaForeColorLabel() As Color
+            Get
+                Return lbl.ForeColor
+            End Get
+            Set(ByVal value As Color)
+                lbl.ForeColor = value
+            End Set
+        End Property
+
+        Public Property aaForeColor() As Color
+            Get
+                Return txt.ForeColor
+            End Get
+            Set(ByVal value As Color)
+                txt.ForeColor = value
+            End Set
+        End Property
+
+        Public Property aaFontText() As Font
+            Get
+                Return txt.Font
+            End Get
+            Set(ByVal value As Font)
+                txt.Font = value
+            End Set
+        End Property
+
+        Public Property aaMultiline() As Boolean
+            Get
+                Return txt.Multiline
+            End Get
+            Set(ByVal value As Boolean)
+                txt.Multiline = value
+            End Set
+        End Property
+
+        Public Property aaReadOnly() As Boolean
+            Get
+                Return txt.ReadOnly
+            End Get
+            Set(ByVal value As Boolean)
+                txt.ReadOnly = value
+            End Set
+        End Property
+
+        Public Property aaTextAlign() As HorizontalAlignment
+            Get
+                Return txt.TextAlign
+            End Get
+            Set(ByVal value As HorizontalAlignment)
+                txt.TextAlign = value
+            End Set
+        End Property
+    End Class
+End Namespace

@@ -1,0 +1,96 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Test helpers: a fresh database with the data sets of tests/data, and the report forms opened as the
+''' launcher opens them, with the criteria dialog answered by Nhận.
+''' </summary>
+Public Module KiemThu
+    Private bDaChuanBi As Boolean = False
+
+    Public ReadOnly Property ThuMucGoc As String
+        Get
+            Return Path.GetFullPath(GetType(KiemThu).Assembly.GetCustomAttributes(GetType(Reflection.AssemblyMetadataAttribute), False).Cast(Of Reflection.AssemblyMetadataAttribute)().First(Function(a) a.Key = "ThuMucGoc").Value)
+        End Get
+    End Property
+
+    ''' <summary>Builds the database from nothing (db/start.sh) and loads tests/data/*.sql, once per run.</summary>
+    Public Sub ChuanBi()
+        If bDaChuanBi Then Return
+        Dim p As Process = Process.Start(New ProcessStartInfo("bash", "db/start.sh") With {.WorkingDirectory = ThuMucGoc, .UseShellExecute = False})
+        p.WaitForExit()
+        If p.ExitCode <> 0 Then Throw New Exception("db/start.sh failed")
+        Directory.CreateDirectory(Path.Combine(ThuMucGoc, "tests", "data"))
+        For Each f As String In Directory.GetFiles(Path.Combine(ThuMucGoc, "tests", "data"), "*.sql").OrderBy(Function(x) x, StringComparer.Ordinal)
+            ChayLenh(File.ReadAllText(f))
+        Next
+        bDaChuanBi = True
+    End Sub
+
+    ''' <summary>Runs SQL text of the tests themselves on the test database.</summary>
+    Public Sub ChayLenh(ByVal strSql As String)
+        Dim cs As String = Environment.GetEnvironmentVariable("S10_CONNECTION")
+        If String.IsNullOrEmpty(cs) Then cs = "Server=127.0.0.1;Port=3310;Database=dbo;User ID=s10;Password=s10;CharSet=utf8mb4"
+        Using cn As New MySqlConnector.MySqlConnection(cs)
+            cn.Open()
+            Using cmd As New MySqlConnector.MySqlCommand(strSql, cn)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Opens a form as the launcher does. While its criteria dialog is up, chonTieuChi may set the
+    ''' dialog's controls, then Nhận is pressed. The report is shown and returned.
+    ''' </summary>
+    Public Function MoBaoCao(ByVal strTenForm As String, Optional ByVal chonTieuChi As Action(Of Object) = Nothing, Optional ByVal strUser As String = "", Optional ByVal lg As String = "v") As Form
+        ChuanBi()
+        Dim t As New Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms
+                                   Dim dlg As Form = f
+                                   If dlg.Visible AndAlso dlg.Name.StartsWith("S10F_BELTEVIK_") Then
+                                       t.Stop()
+                                       If chonTieuChi IsNot Nothing Then chonTieuChi(dlg)
+                                       NutBam(dlg, "btnNhan").PerformClick()
+                                       Exit For
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+        Dim frm As Form
+        Try
+            frm = Launcher.TaoForm(strTenForm, strUser, lg)
+        Finally
+            t.Stop()
+            t.Dispose()
+        End Try
+        If frm IsNot Nothing Then
+            frm.Show()
+            Application.DoEvents()
+        End If
+        Return frm
+    End Function
+
+    ''' <summary>A control of a form by name (late bound, so the test can set aaValue, aaValueCode ...).</summary>
+    Public Function DieuKhien(ByVal f As Control, ByVal strTen As String) As Object
+        Return f.Controls.Find(strTen, True)(0)
+    End Function
+
+    Public Function NutBam(ByVal f As Control, ByVal strTen As String) As Button
+        Return CType(DieuKhien(f, strTen), Button)
+    End Function
+
+    Public Function Luoi(ByVal f As Form) As C1.Win.C1FlexGrid.C1FlexGrid
+        Return CType(DieuKhien(f, "g"), C1.Win.C1FlexGrid.C1FlexGrid)
+    End Function
+
+    ''' <summary>The grid's data and total rows as text, one line per row, cells of the named columns joined by |.</summary>
+    Public Function DongLuoi(ByVal g As C1.Win.C1FlexGrid.C1FlexGrid, ByVal ParamArray cot As String()) As List(Of String)
+        Dim kq As New List(Of String)
+        For r As Integer = g.Rows.Fixed To g.Rows.Count - 1
+            Dim dong As Integer = r
+            kq.Add(String.Join("|", cot.Select(Function(c) Convert.ToString(g(dong, c)))))
+        Next
+        Return kq
+    End Function
+End Module
