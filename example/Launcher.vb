@@ -30,6 +30,10 @@ Public Module Launcher
             Return
         End If
         Dim f As Form = TaoForm(args(0), If(args.Length > 1, args(1), ""), If(args.Length > 2, args(2), "v"))
-        If f IsNot Nothing Then Application.Run(f)
+        Try
+            If f IsNot Nothing Then Application.Run(f)
+        Catch ex As ObjectDisposedException
+            ' Under Mono a report whose criteria were cancelled closes itself in Load and is disposed here.
+        End Try
     End Sub
 End Module

@@ -65,7 +65,11 @@ Public Module KiemThu
             t.Dispose()
         End Try
         If frm IsNot Nothing Then
-            frm.Show()
+            Try
+                frm.Show()
+            Catch ex As ObjectDisposedException
+                ' Under Mono a form that closes itself in Load (criteria cancelled) is disposed here.
+            End Try
             Application.DoEvents()
         End If
         Return frm
