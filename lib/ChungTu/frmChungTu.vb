@@ -25,6 +25,7 @@ Namespace ChungTu
         ' Header: first row of dtH, one grid row per column. Lines: dtL in a grid (Nothing = no lines).
         Protected Sub aaHienThi(ByVal strTitle As String, ByVal dtH As DataTable, ByVal dtL As DataTable)
             dtHeader = dtH : dtLines = dtL
+            Name = Me.GetType().Name ' CheckFormIsLoad tells windows apart by Name
             Text = strTitle
             Width = 900 : Height = 600
             For Each g As DataGridView In New DataGridView() {gHeader, gLines}

@@ -75,11 +75,9 @@ Namespace C1.Win.C1FlexGrid
     End Class
 
     Public Class CellStyleCollection
-        Private ReadOnly mGrid As C1FlexGrid
         Private ReadOnly mNamed As New Dictionary(Of String, CellStyle)(StringComparer.OrdinalIgnoreCase)
         Private ReadOnly mBuiltIn As New Dictionary(Of CellStyleEnum, CellStyle)
-        Friend Sub New(ByVal grid As C1FlexGrid)
-            mGrid = grid
+        Friend Sub New()
             For Each e As CellStyleEnum In New CellStyleEnum() {CellStyleEnum.GrandTotal, CellStyleEnum.Subtotal0, CellStyleEnum.Subtotal1, CellStyleEnum.Subtotal2}
                 mBuiltIn(e) = New CellStyle
             Next
@@ -130,6 +128,7 @@ Namespace C1.Win.C1FlexGrid
     Public Class Row
         Inherits RowCol
         Friend Data() As Object
+        Friend DataRow As DataRow
         Friend CellStyles() As CellStyle
         Friend mIsNode As Boolean
         Friend Level As Integer
@@ -239,10 +238,6 @@ Namespace C1.Win.C1FlexGrid
 
         Friend ReadOnly RowList As New List(Of Row)
         Friend ReadOnly ColList As New List(Of Column)
-        Private ReadOnly mRows As RowCollection
-        Private ReadOnly mCols As ColumnCollection
-        Private ReadOnly mStyles As CellStyleCollection
-        Private ReadOnly mTree As New GridTree
         Private mDataSource As Object
         Private mRedraw As Boolean = True, mDirty As Boolean = True
         Private mRow As Integer = -1, mCol As Integer = -1
@@ -257,14 +252,18 @@ Namespace C1.Win.C1FlexGrid
         Public Sub New()
             SetStyle(ControlStyles.UserPaint Or ControlStyles.AllPaintingInWmPaint Or ControlStyles.OptimizedDoubleBuffer Or
                      ControlStyles.ResizeRedraw Or ControlStyles.Selectable Or ControlStyles.StandardClick Or ControlStyles.StandardDoubleClick, True)
-            mRows = New RowCollection(Me)
-            mCols = New ColumnCollection(Me)
-            mStyles = New CellStyleCollection(Me)
+            Rows = New RowCollection(Me)
+            Cols = New ColumnCollection(Me)
+            Styles = New CellStyleCollection()
             BackColor = SystemColors.Window
             vs.Dock = DockStyle.Right
             hs.Dock = DockStyle.Bottom
-            AddHandler vs.ValueChanged, Sub() Invalidate()
-            AddHandler hs.ValueChanged, Sub() Invalidate()
+            Dim scrolled As EventHandler = Sub(sender, e)
+                                               CloseEditor(True)
+                                               Invalidate()
+                                           End Sub
+            AddHandler vs.ValueChanged, scrolled
+            AddHandler hs.ValueChanged, scrolled
             Controls.Add(vs)
             Controls.Add(hs)
             Build(Nothing)
@@ -282,46 +281,12 @@ Namespace C1.Win.C1FlexGrid
         Public Property ColumnInfo As String = ""
         Public Property StyleInfo As String = ""
         Public Property ExtendLastCol As Boolean
-        Private mBorder As Util.BaseControls.BorderStyleEnum = Util.BaseControls.BorderStyleEnum.Fixed3D
-        Public Property BorderStyle As Util.BaseControls.BorderStyleEnum
-            Get
-                Return mBorder
-            End Get
-            Set(ByVal value As Util.BaseControls.BorderStyleEnum)
-                mBorder = value
-                Invalidate()
-            End Set
-        End Property
-        Private mSelMode As SelectionModeEnum = SelectionModeEnum.Row
-        Public Property SelectionMode As SelectionModeEnum
-            Get
-                Return mSelMode
-            End Get
-            Set(ByVal value As SelectionModeEnum)
-                mSelMode = value
-                Invalidate()
-            End Set
-        End Property
+        Public Property BorderStyle As Util.BaseControls.BorderStyleEnum = Util.BaseControls.BorderStyleEnum.Fixed3D
+        Public Property SelectionMode As SelectionModeEnum = SelectionModeEnum.Row
         Public ReadOnly Property Rows As RowCollection
-            Get
-                Return mRows
-            End Get
-        End Property
         Public ReadOnly Property Cols As ColumnCollection
-            Get
-                Return mCols
-            End Get
-        End Property
         Public ReadOnly Property Styles As CellStyleCollection
-            Get
-                Return mStyles
-            End Get
-        End Property
-        Public ReadOnly Property Tree As GridTree
-            Get
-                Return mTree
-            End Get
-        End Property
+        Public ReadOnly Property Tree As New GridTree
         ''' <summary>False stops painting; setting True paints again.</summary>
         Public Property Redraw As Boolean
             Get
@@ -390,7 +355,7 @@ Namespace C1.Win.C1FlexGrid
             If dt IsNot Nothing Then
                 For Each dr As DataRow In dt.Rows
                     If dr.RowState = DataRowState.Deleted Then Continue For
-                    Dim r As New Row(Me, RowList, ColList.Count)
+                    Dim r As New Row(Me, RowList, ColList.Count) With {.DataRow = dr}
                     For c As Integer = 0 To dt.Columns.Count - 1
                         r.Data(c + 1) = If(IsDBNull(dr(c)), Nothing, dr(c))
                     Next
@@ -405,7 +370,7 @@ Namespace C1.Win.C1FlexGrid
         End Sub
 
         Private Function ColIndex(ByVal colName As String) As Integer
-            Dim c As Column = mCols(colName)
+            Dim c As Column = Cols(colName)
             If c Is Nothing Then Throw New ArgumentException("Column '" & colName & "' not found.")
             Return c.Index
         End Function
@@ -416,10 +381,16 @@ Namespace C1.Win.C1FlexGrid
                 Return RowList(row).Data(ColIndex(colName))
             End Get
             Set(ByVal value As Object)
-                RowList(row).Data(ColIndex(colName)) = If(IsDBNull(value), Nothing, value)
-                Changed()
+                GhiO(row, ColIndex(colName), value)
             End Set
         End Property
+
+        ''' <summary>Writes a cell and, on a bound row, its DataRow too, as a bound grid does.</summary>
+        Private Sub GhiO(ByVal row As Integer, ByVal col As Integer, ByVal value As Object)
+            RowList(row).Data(col) = If(IsDBNull(value), Nothing, value)
+            If RowList(row).DataRow IsNot Nothing Then RowList(row).DataRow(col - 1) = If(value Is Nothing, DBNull.Value, value)
+            Changed()
+        End Sub
 
         Public Sub SetCellStyle(ByVal row As Integer, ByVal col As Integer, ByVal style As CellStyle)
             Dim r As Row = RowList(row)
@@ -444,8 +415,8 @@ Namespace C1.Win.C1FlexGrid
                 Changed()
                 Return
             End If
-            Dim byKey As Boolean = groupOn >= mCols.Fixed AndAlso groupOn < ColList.Count
-            Dim i As Integer = mRows.Fixed
+            Dim byKey As Boolean = groupOn >= Cols.Fixed AndAlso groupOn < ColList.Count
+            Dim i As Integer = Rows.Fixed
             Do While i < RowList.Count
                 If RowList(i).IsNode Then
                     i += 1
@@ -468,7 +439,7 @@ Namespace C1.Win.C1FlexGrid
                 ' a node of this level may already sit above the group (among inner nodes)
                 Dim node As Row = Nothing
                 Dim p As Integer = first - 1
-                Do While p >= mRows.Fixed AndAlso RowList(p).IsNode AndAlso RowList(p).Level >= level
+                Do While p >= Rows.Fixed AndAlso RowList(p).IsNode AndAlso RowList(p).Level >= level
                     If RowList(p).Level = level AndAlso RowList(p).GroupOn = groupOn Then
                         node = RowList(p)
                         Exit Do
@@ -477,12 +448,12 @@ Namespace C1.Win.C1FlexGrid
                 Loop
                 If node Is Nothing Then
                     Dim at As Integer = first
-                    Do While at - 1 >= mRows.Fixed AndAlso RowList(at - 1).IsNode AndAlso RowList(at - 1).Level > level
+                    Do While at - 1 >= Rows.Fixed AndAlso RowList(at - 1).IsNode AndAlso RowList(at - 1).Level > level
                         at -= 1
                     Loop
                     node = New Row(Me, RowList, ColList.Count) With {.mIsNode = True, .Level = level, .GroupOn = groupOn}
                     Dim text As String = If(String.IsNullOrEmpty(caption), CStr(If(key, "")), String.Format(caption, key))
-                    Dim capCol As Integer = If(byKey, groupOn, If(mTree.Column >= mCols.Fixed AndAlso mTree.Column < ColList.Count, mTree.Column, mCols.Fixed))
+                    Dim capCol As Integer = If(byKey, groupOn, If(Tree.Column >= Cols.Fixed AndAlso Tree.Column < ColList.Count, Tree.Column, Cols.Fixed))
                     If capCol < ColList.Count Then node.Data(capCol) = text
                     RowList.Insert(at, node)
                     j += 1
@@ -529,7 +500,7 @@ Namespace C1.Win.C1FlexGrid
         ''' <summary>Opens a TextBox over the cell (key, when not NullChar, starts its text). Enter or
         ''' leaving commits the text into the cell and raises AfterEdit; Esc cancels.</summary>
         Public Function StartEditing(ByVal row As Integer, ByVal col As Integer, ByVal key As Char) As Boolean
-            If Not AllowEditing OrElse row < mRows.Fixed OrElse row >= RowList.Count OrElse col < mCols.Fixed OrElse col >= ColList.Count Then Return False
+            If Not AllowEditing OrElse row < Rows.Fixed OrElse row >= RowList.Count OrElse col < Cols.Fixed OrElse col >= ColList.Count Then Return False
             If Not RowList(row).Visible OrElse Not ColList(col).Visible Then Return False
             CloseEditor(True)
             mRow = row
@@ -581,8 +552,7 @@ Namespace C1.Win.C1FlexGrid
             ElseIf IsNumType(ColList(c).DataType) AndAlso IsNumeric(text) Then
                 v = CDec(text)
             End If
-            RowList(r).Data(c) = v
-            Changed()
+            GhiO(r, c, v)
             RaiseEvent AfterEdit(Me, New RowColEventArgs(r, c))
         End Sub
 
@@ -606,7 +576,7 @@ Namespace C1.Win.C1FlexGrid
         Private Sub UpdateScroll()
             If Not mDirty Then Return
             mDirty = False
-            Dim page As Integer = Math.Max(1, (ClientSize.Height - hs.Height) \ mRows.DefaultSize - 1)
+            Dim page As Integer = Math.Max(1, (ClientSize.Height - hs.Height) \ Rows.DefaultSize - 1)
             Dim nr As Integer = ScrollRows().Count
             vs.LargeChange = page
             vs.Maximum = Math.Max(0, nr - 1)
@@ -620,7 +590,7 @@ Namespace C1.Win.C1FlexGrid
 
         Private Function ScrollRows() As List(Of Integer)
             Dim l As New List(Of Integer)
-            For r As Integer = mRows.Fixed To RowList.Count - 1
+            For r As Integer = Rows.Fixed To RowList.Count - 1
                 If RowList(r).Visible Then l.Add(r)
             Next
             Return l
@@ -628,7 +598,7 @@ Namespace C1.Win.C1FlexGrid
 
         Private Function ScrollCols() As List(Of Integer)
             Dim l As New List(Of Integer)
-            For c As Integer = mCols.Fixed To ColList.Count - 1
+            For c As Integer = Cols.Fixed To ColList.Count - 1
                 If ColList(c).Visible Then l.Add(c)
             Next
             Return l
@@ -644,7 +614,7 @@ Namespace C1.Win.C1FlexGrid
         Private Sub GetLayout(ByRef cs As List(Of Integer()), ByRef rs As List(Of Integer()))
             UpdateScroll()
             Dim area As Rectangle = DataArea
-            Dim h As Integer = mRows.DefaultSize
+            Dim h As Integer = Rows.DefaultSize
             cs = New List(Of Integer())
             Dim x As Integer = 0
             If ColList(0).Visible Then
@@ -675,18 +645,18 @@ Namespace C1.Win.C1FlexGrid
             GetLayout(cs, rs)
             Dim c = cs.Find(Function(a) a(0) = col), r = rs.Find(Function(a) a(0) = row)
             If c Is Nothing OrElse r Is Nothing Then Return Rectangle.Empty
-            Return New Rectangle(c(1), r(1), c(2), mRows.DefaultSize)
+            Return New Rectangle(c(1), r(1), c(2), Rows.DefaultSize)
         End Function
 
         Private Sub EnsureVisible(ByVal row As Integer, ByVal col As Integer)
             UpdateScroll()
-            If row >= mRows.Fixed Then
+            If row >= Rows.Fixed Then
                 Dim k As Integer = ScrollRows().IndexOf(row)
-                Dim page As Integer = Math.Max(1, DataArea.Height \ mRows.DefaultSize - 1)
+                Dim page As Integer = Math.Max(1, DataArea.Height \ Rows.DefaultSize - 1)
                 If k >= 0 AndAlso k < vs.Value Then vs.Value = k
                 If k >= 0 AndAlso k >= vs.Value + page Then vs.Value = Math.Min(vs.Maximum, k - page + 1)
             End If
-            If col >= mCols.Fixed Then
+            If col >= Cols.Fixed Then
                 Dim k As Integer = ScrollCols().IndexOf(col)
                 If k >= 0 AndAlso k < hs.Value Then hs.Value = k
                 If k > hs.Value Then
@@ -708,7 +678,7 @@ Namespace C1.Win.C1FlexGrid
                 If pt.X >= c(1) AndAlso pt.X < c(1) + c(2) Then col = c(0)
             Next
             For Each r In rs
-                If pt.Y >= r(1) AndAlso pt.Y < r(1) + mRows.DefaultSize Then row = r(0)
+                If pt.Y >= r(1) AndAlso pt.Y < r(1) + Rows.DefaultSize Then row = r(0)
             Next
             Return row >= 0 AndAlso col >= 0
         End Function
@@ -719,7 +689,7 @@ Namespace C1.Win.C1FlexGrid
                 Dim d As Date = CDate(v)
                 Return If(d.TimeOfDay.Ticks = 0, d.ToString("dd/MM/yyyy"), d.ToString("dd/MM/yyyy HH:mm"))
             End If
-            If forDisplay AndAlso IsNumType(v.GetType()) Then Return Convert.ToDecimal(v).ToString("#,##0.##")
+            If forDisplay AndAlso (TypeOf v Is Decimal OrElse TypeOf v Is Double OrElse TypeOf v Is Single) Then Return String.Format("{0:#,##0.##}", v)
             Return v.ToString()
         End Function
 
@@ -733,7 +703,7 @@ Namespace C1.Win.C1FlexGrid
             gr.Clear(BackColor)
             Dim cs As List(Of Integer()) = Nothing, rs As List(Of Integer()) = Nothing
             GetLayout(cs, rs)
-            Dim h As Integer = mRows.DefaultSize
+            Dim h As Integer = Rows.DefaultSize
             Dim maxLevel As Integer = 0
             For Each r As Row In RowList
                 If r.IsNode Then maxLevel = Math.Max(maxLevel, r.Level)
@@ -749,14 +719,14 @@ Namespace C1.Win.C1FlexGrid
                         Dim fore As Color = ForeColor
                         Dim fnt As Font = Font
                         If Not fixedCell AndAlso r.IsNode Then
-                            Dim st As CellStyle = mStyles(If(r.GroupOn < mCols.Fixed, CellStyleEnum.GrandTotal, CType(CellStyleEnum.Subtotal0 + Math.Min(Math.Max(r.Level, 0), 2), CellStyleEnum)))
+                            Dim st As CellStyle = Styles(If(r.GroupOn < Cols.Fixed, CellStyleEnum.GrandTotal, CType(CellStyleEnum.Subtotal0 + Math.Min(Math.Max(r.Level, 0), 2), CellStyleEnum)))
                             back = Pick(st.BackColor, back) : fore = Pick(st.ForeColor, fore) : fnt = If(st.Font, fnt)
                         End If
                         If r.CellStyles IsNot Nothing AndAlso c < r.CellStyles.Length AndAlso r.CellStyles(c) IsNot Nothing Then
                             Dim st As CellStyle = r.CellStyles(c)
                             back = Pick(st.BackColor, back) : fore = Pick(st.ForeColor, fore) : fnt = If(st.Font, fnt)
                         End If
-                        If Not fixedCell AndAlso ri(0) = mRow AndAlso (mSelMode = SelectionModeEnum.Row OrElse c = mCol) Then
+                        If Not fixedCell AndAlso ri(0) = mRow AndAlso (SelectionMode = SelectionModeEnum.Row OrElse c = mCol) Then
                             back = SystemColors.Highlight : fore = SystemColors.HighlightText
                         End If
                         Using b As New SolidBrush(back)
@@ -771,7 +741,7 @@ Namespace C1.Win.C1FlexGrid
                             flags = flags Or TextFormatFlags.Right
                         End If
                         Dim tr As Rectangle = Rectangle.Inflate(rc, -2, 0)
-                        If c = mTree.Column AndAlso ri(0) > 0 AndAlso maxLevel > 0 Then
+                        If c = Tree.Column AndAlso ri(0) > 0 AndAlso maxLevel > 0 Then
                             Dim indent As Integer = 10 * If(r.IsNode, Math.Max(r.Level - 1, 0), maxLevel)
                             tr = New Rectangle(tr.X + indent, tr.Y, Math.Max(0, tr.Width - indent), tr.Height)
                         End If
@@ -779,7 +749,7 @@ Namespace C1.Win.C1FlexGrid
                     Next
                 Next
             End Using
-            If mBorder = Util.BaseControls.BorderStyleEnum.Fixed3D Then
+            If BorderStyle = Util.BaseControls.BorderStyleEnum.Fixed3D Then
                 ControlPaint.DrawBorder3D(gr, ClientRectangle, Border3DStyle.Sunken)
             Else
                 ControlPaint.DrawBorder(gr, ClientRectangle, SystemColors.ControlDarkDark, ButtonBorderStyle.Solid)
@@ -802,9 +772,9 @@ Namespace C1.Win.C1FlexGrid
                     If e.X >= rc.Right - 4 Then
                         resizeCol = c : resizeX = e.X : resizeW = ColList(c).Width
                     End If
-                ElseIf r >= mRows.Fixed Then
+                ElseIf r >= Rows.Fixed Then
                     mRow = r
-                    If c >= mCols.Fixed Then mCol = c
+                    If c >= Cols.Fixed Then mCol = c
                     Invalidate()
                 End If
             End If
@@ -843,7 +813,7 @@ Namespace C1.Win.C1FlexGrid
         End Function
 
         Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
-            Dim page As Integer = Math.Max(1, DataArea.Height \ mRows.DefaultSize - 1)
+            Dim page As Integer = Math.Max(1, DataArea.Height \ Rows.DefaultSize - 1)
             Select Case e.KeyCode
                 Case Keys.Up : Row = MoveIn(ScrollRows(), mRow, -1)
                 Case Keys.Down : Row = MoveIn(ScrollRows(), mRow, 1)
