@@ -43,8 +43,8 @@ Module mdlBaoCao
             If frm.Name = arr_f(i).Name Then
                 blFoundForm = True
                 For j = 1 To TotalForm
-                    If frm.Name = myForm(i).Name Then
-                        myForm(i).Activate()
+                    If frm.Name = arr_f(i).Name Then
+                        arr_f(i).Activate()
                         Exit Function
                     End If
                 Next
