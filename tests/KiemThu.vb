@@ -44,26 +44,20 @@ Public Module KiemThu
     ''' </summary>
     Public Function MoBaoCao(ByVal strTenForm As String, Optional ByVal chonTieuChi As Action(Of Object) = Nothing, Optional ByVal strUser As String = "", Optional ByVal lg As String = "v") As Form
         ChuanBi()
-        Dim t As New Timer With {.Interval = 50}
-        AddHandler t.Tick, Sub()
+        Dim daNhan As Boolean = False
+        Dim frm As Form = Nothing
+        ChayVaDongThongBao(Sub() frm = Launcher.TaoForm(strTenForm, strUser, lg),
+                           Sub()
                                For Each f As Form In Application.OpenForms
                                    Dim dlg As Form = f
-                                   If dlg.Visible AndAlso dlg.Name.StartsWith("S10F_BELTEVIK_") Then
-                                       t.Stop()
+                                   If Not daNhan AndAlso dlg.Visible AndAlso dlg.Name.StartsWith("S10F_BELTEVIK_") Then
+                                       daNhan = True
                                        If chonTieuChi IsNot Nothing Then chonTieuChi(dlg)
                                        NutBam(dlg, "btnNhan").PerformClick()
                                        Exit For
                                    End If
                                Next
-                           End Sub
-        t.Start()
-        Dim frm As Form
-        Try
-            frm = Launcher.TaoForm(strTenForm, strUser, lg)
-        Finally
-            t.Stop()
-            t.Dispose()
-        End Try
+                           End Sub)
         If frm IsNot Nothing Then
             Try
                 frm.Show()
@@ -74,6 +68,41 @@ Public Module KiemThu
         End If
         Return frm
     End Function
+
+    ''' <summary>Texts of the message boxes closed by the helpers below, newest last.</summary>
+    Public ThongBao As New List(Of String)
+
+    ''' <summary>Presses a button; a message box it raises is closed and its text returned (Nothing if none).</summary>
+    Public Function Bam(ByVal b As Button) As String
+        Dim n As Integer = ThongBao.Count
+        ChayVaDongThongBao(Sub()
+                               b.PerformClick()
+                               Application.DoEvents()
+                           End Sub)
+        Return If(ThongBao.Count = n, Nothing, String.Join(" ", ThongBao.Skip(n)))
+    End Function
+
+    ''' <summary>Runs viec while a timer closes any message box (so none blocks the run) and runs moiLan on each tick.</summary>
+    Private Sub ChayVaDongThongBao(ByVal viec As Action, Optional ByVal moiLan As Action = Nothing)
+        Dim t As New Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                   If f.GetType().Name = "MessageBoxForm" Then
+                                       Dim fi As Reflection.FieldInfo = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                       ThongBao.Add(If(fi Is Nothing, f.Text, CStr(fi.GetValue(f))))
+                                       f.Close()
+                                   End If
+                               Next
+                               If moiLan IsNot Nothing Then moiLan()
+                           End Sub
+        t.Start()
+        Try
+            viec()
+        Finally
+            t.Stop()
+            t.Dispose()
+        End Try
+    End Sub
 
     ''' <summary>A control of a form by name (late bound, so the test can set aaValue, aaValueCode ...).</summary>
     Public Function DieuKhien(ByVal f As Control, ByVal strTen As String) As Object
