@@ -67,31 +67,20 @@ Public Class DebtsTests
         End Try
     End Sub
 
-    ''' <summary>Nhận with no customer shows "Bạn chưa chọn khách hàng" and keeps the dialog open (the message box is closed here).</summary>
+    ''' <summary>Nhận with no customer shows "Bạn chưa chọn khách hàng" and keeps the dialog open.</summary>
     <Fact>
     Public Sub PhaiThuChiTiet_TuChoiKhachHangTrong()
         Dim bConMo As Boolean = False, strThongBao As String = Nothing
         Dim f As Form = KiemThu.MoBaoCao("S10F_BC_CongNoPhaiThuChiTiet",
             Sub(d)
-                Dim t As New Timer With {.Interval = 50}
-                AddHandler t.Tick, Sub()
-                                       For Each m As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                           If m IsNot d AndAlso m.Visible AndAlso m.Modal Then
-                                               strThongBao = m.Text
-                                               m.Close()
-                                           End If
-                                       Next
-                                   End Sub
-                t.Start()
                 DieuKhien(d, "cboMaKH").aaValueCode = ""
-                NutBam(d, "btnNhan").PerformClick()
-                t.Stop()
+                strThongBao = KiemThu.Bam(NutBam(d, "btnNhan"))
                 bConMo = CType(d, Form).Visible
                 TieuChi(d, dDau, dCuoi, {"cboMaKH", "KH7B"})
             End Sub)
         Try
             Assert.True(bConMo)
-            Assert.Equal("Thong Bao", strThongBao)
+            Assert.Equal("Bạn chưa chọn khách hàng", strThongBao)
             Assert.Equal({"HD7-03|600000|600000", "TỔNG CỘNG:|600000|600000"}, Dong(f, {"SoCT", "PSTang", "PSGiam"}))
         Finally
             f.Close()
