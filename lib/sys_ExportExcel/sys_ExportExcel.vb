@@ -38,7 +38,11 @@ Namespace sys_ExportExcel
             aaCanCot = bTuDongCanCot
         End Sub
 
+        ' A path under the program's folder is taken under the application's base folder: the same folder
+        ' when the program runs, the test output (where the templates are copied) when a test host runs it.
         Private Shared Function aaDuongDan(ByVal s As String) As String
+            Dim strGoc As String = System.Windows.Forms.Application.StartupPath
+            If s.StartsWith(strGoc) Then s = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("\"c, "/"c) & s.Substring(strGoc.Length)
             Return s.Replace("\"c, Path.DirectorySeparatorChar)
         End Function
 
