@@ -4,14 +4,11 @@ Namespace sg_Controls
     ''' aaValueCode/aaValueName là mã/tên dòng đang chọn ("" khi chưa chọn), gán vào thì chọn dòng đó.
     ''' </summary>
     Public Class sg_ComboTwoCol
-        Inherits UserControl
+        Inherits sg_CoNhan
 
-        Private lbl As New Label
         Private cbo As New ComboBox
         Private dtNguon As DataTable
 
-        Public Property aaAcceptNextControl As Boolean
-        Public Property aaBorderLine As Boolean
         Public Property aaCodeWidth As Integer
         Public Property aaField3 As String
         Public Property aaField4 As String
@@ -22,12 +19,7 @@ Namespace sg_Controls
 
         Public Sub New()
             cbo.DropDownStyle = ComboBoxStyle.DropDownList
-            cbo.Dock = DockStyle.Fill
-            lbl.Dock = DockStyle.Left
-            lbl.TextAlign = ContentAlignment.MiddleLeft
-            lbl.Width = 100
-            Me.Controls.Add(cbo)
-            Me.Controls.Add(lbl)
+            ThemNhap(cbo)
         End Sub
 
         Public Property aaDataSource() As DataTable
@@ -91,32 +83,6 @@ Namespace sg_Controls
             cbo.SelectedIndex = idx
         End Sub
 
-        Public Property aaLabel() As String
-            Get
-                Return lbl.Text
-            End Get
-            Set(ByVal value As String)
-                lbl.Text = value
-            End Set
-        End Property
-
-        Public Property aaLabelWidth() As Integer
-            Get
-                Return lbl.Width
-            End Get
-            Set(ByVal value As Integer)
-                lbl.Width = value
-            End Set
-        End Property
-
-        Public Property aaForeColorLabel() As Color
-            Get
-                Return lbl.ForeColor
-            End Get
-            Set(ByVal value As Color)
-                lbl.ForeColor = value
-            End Set
-        End Property
 
         Public Property aaMaxDropDownItems() As Integer
             Get

@@ -1,13 +1,10 @@
 Namespace sg_Controls
     ''' <summary>Nhãn + ô nhập; aaText là nội dung ô nhập.</summary>
     Public Class sg_TextBox
-        Inherits UserControl
+        Inherits sg_CoNhan
 
-        Private lbl As New Label
         Private txt As New TextBox
 
-        Public Property aaAcceptNextControl As Boolean
-        Public Property aaBorderLine As Boolean
         Public Property aaCustomFormat As String
         Public Property aaDecimalPoint As Boolean
         Public Property aaFormatThousands As Boolean
@@ -16,12 +13,7 @@ Namespace sg_Controls
         Public Property aaSelectAllFocus As Boolean
 
         Public Sub New()
-            txt.Dock = DockStyle.Fill
-            lbl.Dock = DockStyle.Left
-            lbl.TextAlign = ContentAlignment.MiddleLeft
-            lbl.Width = 100
-            Me.Controls.Add(txt)
-            Me.Controls.Add(lbl)
+            ThemNhap(txt)
         End Sub
 
         Public Property aaText() As String
@@ -33,32 +25,6 @@ Namespace sg_Controls
             End Set
         End Property
 
-        Public Property aaLabel() As String
-            Get
-                Return lbl.Text
-            End Get
-            Set(ByVal value As String)
-                lbl.Text = value
-            End Set
-        End Property
-
-        Public Property aaLabelWidth() As Integer
-            Get
-                Return lbl.Width
-            End Get
-            Set(ByVal value As Integer)
-                lbl.Width = value
-            End Set
-        End Property
-
-        Public Property aaForeColorLabel() As Color
-            Get
-                Return lbl.ForeColor
-            End Get
-            Set(ByVal value As Color)
-                lbl.ForeColor = value
-            End Set
-        End Property
 
         Public Property aaForeColor() As Color
             Get
