@@ -176,9 +176,9 @@ Public Class S10F_BC_CongNoPhaiThuChiTiet
                 tmp.XuatDuLieu(oExcel, wBook, wSheets, dtExcel.Rows(c), ColPos, 1)
                 ColPos = ColPos + 1
             Next
-            ' Xuat thong tin nha cung cap 4
+            ' Xuat thong tin khach hang 4
             MaKH = GetInfoKhachHang(strMaKH)
-            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Nhà cung cấp: " & MaKH.Rows(0)("TenKH"), 4, 0, , , , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.xlTextMaKH, , False)
+            tmp.XuatDuLieu(oExcel, wBook, wSheets, "Khách hàng: " & MaKH.Rows(0)("TenKH"), 4, 0, , , , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.xlTextMaKH, , False)
             'Xuat thong tin ngay thang
             tmp.XuatDuLieu(oExcel, wBook, wSheets, "Từ ngày: " & Microsoft.VisualBasic.Format(dTuNgay, "dd/MM/yyyy") & " đến ngày: " & Microsoft.VisualBasic.Format(dDenNgay, "dd/MM/yyyy"), 5, 0, , , , , , sys_ExportExcel.sys_ExportExcel.isTextAlign.xlTextMaKH)
             If dtCompany.Rows.Count > 0 Then

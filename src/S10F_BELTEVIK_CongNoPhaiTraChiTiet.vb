@@ -89,7 +89,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiTraChiTiet
 #Region "Mouse and key Event"
     Private Sub btnNhan_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnNhan.Click
         If Me.cboMaKH.aaValueCode = "" Then
-            MsgBox("Bạn chưa chọn khách hàng", MsgBoxStyle.OkOnly, "Thong Bao")
+            MsgBox("Bạn chưa chọn nhà cung cấp", MsgBoxStyle.OkOnly, "Thong Bao")
             Me.cboMaKH.Focus()
             Return
         End If
