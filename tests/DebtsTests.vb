@@ -1,5 +1,3 @@
-Imports System.Globalization
-
 ''' <summary>
 ''' Receivable and payable reports (issue 7) on tests/data/debts.sql, July 2025. KH7A: opening entry 1,000,000 and June
 ''' HD7-01 (500,000, 100,000 paid at sale) and receipt 300,000 -> opening 1,100,000; July HD7-02 800,000, return TH7-01
@@ -11,56 +9,17 @@ Imports System.Globalization
 Public Class DebtsTests
     Private Shared ReadOnly dDau As New Date(2025, 7, 1), dCuoi As New Date(2025, 7, 31)
 
-    ''' <summary>Sets the dialog's dates and then pairs of (control, code); txt* controls take text.</summary>
-    Private Shared Sub TieuChi(ByVal d As Object, ByVal dTu As Date, ByVal dDen As Date, ByVal ma As String())
-        DieuKhien(d, "dtpTuNgay").aaValue = dTu
-        DieuKhien(d, "dtpDenNgay").aaValue = dDen
-        For i As Integer = 0 To ma.Length - 1 Step 2
-            If ma(i).StartsWith("txt") Then DieuKhien(d, ma(i)).aaText = ma(i + 1) Else DieuKhien(d, ma(i)).aaValueCode = ma(i + 1)
-        Next
-    End Sub
-
-    Private Shared Function Bang(ByVal strForm As String, ByVal cot As String(), ByVal ParamArray ma As String()) As String()
-        Dim f As Form = KiemThu.MoBaoCao(strForm, Sub(d) TieuChi(d, dDau, dCuoi, ma))
-        Try
-            Return Dong(f, cot)
-        Finally
-            f.Close()
-        End Try
-    End Function
-
-    Private Shared Function Dong(ByVal f As Form, ByVal cot As String()) As String()
-        Dim g As C1.Win.C1FlexGrid.C1FlexGrid = Luoi(f)
-        Return Enumerable.Range(g.Rows.Fixed, g.Rows.Count - g.Rows.Fixed).Select(Function(r) String.Join("|", cot.Select(Function(c) O2S(g(r, c))))).ToArray()
-    End Function
-
-    Private Shared Function O2S(ByVal v As Object) As String
-        If v Is Nothing OrElse IsDBNull(v) Then Return ""
-        If IsNumeric(v) AndAlso Not TypeOf v Is String Then Return CDec(v).ToString("0.##", CultureInfo.InvariantCulture)
-        Return v.ToString()
-    End Function
-
-    ''' <summary>F6 as the user presses it: the criteria dialog opens again, gets new dates and Nhận reloads the report.</summary>
-    Private Shared Sub TimLai(ByVal f As Form, ByVal dTu As Date, ByVal dDen As Date, ByVal ParamArray ma As String())
-        NutBam(f, "btnF6").PerformClick()
-        Application.DoEvents()
-        Dim d As Form = Application.OpenForms.Cast(Of Form).First(Function(x) x.Visible AndAlso x.Name.StartsWith("S10F_BELTEVIK_"))
-        TieuChi(d, dTu, dDen, ma)
-        NutBam(d, "btnNhan").PerformClick()
-        Application.DoEvents()
-    End Sub
-
     ''' <summary>The opening balance comes from the documents before the range: moving the start past HD7-02 moves it in.</summary>
     <Fact>
     Public Sub PhaiThuChiTiet_SoDuDauKyVaCuoiKy()
-        Dim f As Form = KiemThu.MoBaoCao("S10F_BC_CongNoPhaiThuChiTiet", Sub(d) TieuChi(d, dDau, dCuoi, {"cboMaKH", "KH7A"}))
+        Dim f As Form = MoBaoCao("S10F_BC_CongNoPhaiThuChiTiet", Chon(dDau, dCuoi, "cboMaKH", "KH7A"))
         Try
             Assert.Equal({"HD7-02|HDBH|800000|0", "TH7-01|TraHangKH|0|50000", "T7-02|TKH|0|200000", "TỔNG CỘNG:||800000|250000"},
-                         Dong(f, {"SoCT", "LoaiCT", "PSTang", "PSGiam"}))
+                         Dong(f, "SoCT", "LoaiCT", "PSTang", "PSGiam"))
             Assert.Equal({1100000D, 1650000D}, {CDec(DieuKhien(f, "txtDauKy").aaText), CDec(DieuKhien(f, "txtCuoiKy").aaText)})
             Assert.Equal("Khách 7A", DieuKhien(f, "lblTenKhach").Text)
-            TimLai(f, New Date(2025, 7, 6), dCuoi, "cboMaKH", "KH7A")
-            Assert.Equal({"TH7-01|0|50000", "T7-02|0|200000", "TỔNG CỘNG:|0|250000"}, Dong(f, {"SoCT", "PSTang", "PSGiam"}))
+            TimLai(f, Chon(New Date(2025, 7, 6), dCuoi, "cboMaKH", "KH7A"))
+            Assert.Equal({"TH7-01|0|50000", "T7-02|0|200000", "TỔNG CỘNG:|0|250000"}, Dong(f, "SoCT", "PSTang", "PSGiam"))
             Assert.Equal({1900000D, 1650000D}, {CDec(DieuKhien(f, "txtDauKy").aaText), CDec(DieuKhien(f, "txtCuoiKy").aaText)})
         Finally
             f.Close()
@@ -71,17 +30,17 @@ Public Class DebtsTests
     <Fact>
     Public Sub PhaiThuChiTiet_TuChoiKhachHangTrong()
         Dim bConMo As Boolean = False, strThongBao As String = Nothing
-        Dim f As Form = KiemThu.MoBaoCao("S10F_BC_CongNoPhaiThuChiTiet",
+        Dim f As Form = MoBaoCao("S10F_BC_CongNoPhaiThuChiTiet",
             Sub(d)
                 DieuKhien(d, "cboMaKH").aaValueCode = ""
-                strThongBao = KiemThu.Bam(NutBam(d, "btnNhan"))
+                strThongBao = Bam(NutBam(d, "btnNhan"))
                 bConMo = CType(d, Form).Visible
-                TieuChi(d, dDau, dCuoi, {"cboMaKH", "KH7B"})
+                TieuChi(d, dDau, dCuoi, "cboMaKH", "KH7B")
             End Sub)
         Try
             Assert.True(bConMo)
             Assert.Equal("Bạn chưa chọn khách hàng", strThongBao)
-            Assert.Equal({"HD7-03|600000|600000", "TỔNG CỘNG:|600000|600000"}, Dong(f, {"SoCT", "PSTang", "PSGiam"}))
+            Assert.Equal({"HD7-03|600000|600000", "TỔNG CỘNG:|600000|600000"}, Dong(f, "SoCT", "PSTang", "PSGiam"))
         Finally
             f.Close()
         End Try
@@ -91,11 +50,11 @@ Public Class DebtsTests
     <Fact>
     Public Sub PhaiThuChoKH_HoaDonTangPhieuThuGiam()
         Dim cot As String() = {"MaKH", "TenKH", "DuDK", "PSTang", "PSGiam", "DuCK"}
-        Dim f As Form = KiemThu.MoBaoCao("S10F_BC_CongNoPhaiThuChoKH", Sub(d) TieuChi(d, dDau, New Date(2025, 7, 7), {}))
+        Dim f As Form = MoBaoCao("S10F_BC_CongNoPhaiThuChoKH", Chon(dDau, New Date(2025, 7, 7)))
         Try
             Assert.Equal({"KH7A|Khách 7A|1100000|800000|0|1900000", "KH7C|Khách 7C|300000|0|0|300000"},
                          Dong(f, cot).Where(Function(s) s.StartsWith("KH7")).ToArray())
-            TimLai(f, dDau, dCuoi)
+            TimLai(f, Chon(dDau, dCuoi))
             Dim kq As String() = Dong(f, cot)
             Assert.Equal({"KH7A|Khách 7A|1100000|800000|250000|1650000", "KH7B|Khách 7B|0|600000|600000|0",
                           "KH7C|Khách 7C|300000|1200000|850000|650000"}, kq.Where(Function(s) s.StartsWith("KH7")).ToArray())
@@ -110,25 +69,25 @@ Public Class DebtsTests
     Public Sub PhaiThuTheoChungTu_HoaDonDaThanhToan()
         Dim cot As String() = {"SoCT", "MaKH", "TongTien", "DaThu", "ConLai"}
         Assert.Equal({"HD7-02|KH7A|800000|250000|550000", "HD7-04|KH7C|1200000|750000|450000"},
-                     Bang("S10F_BC_CongNoPhaiThuTheoChungTu", cot))
+                     Bang("S10F_BC_CongNoPhaiThuTheoChungTu", Chon(dDau, dCuoi), cot))
         Assert.Equal({"HD7-02|KH7A|800000|250000|550000", "HD7-03|KH7B|600000|600000|0", "HD7-04|KH7C|1200000|750000|450000"},
-                     Bang("S10F_BC_CongNoPhaiThuTheoChungTu", cot, "txtHienThiHD", "1"))
-        Assert.Equal({"HD7-04|KH7C|1200000|750000|450000"}, Bang("S10F_BC_CongNoPhaiThuTheoChungTu", cot, "txtSoPhieu", "HD7-04"))
+                     Bang("S10F_BC_CongNoPhaiThuTheoChungTu", Chon(dDau, dCuoi, "txtHienThiHD", "1"), cot))
+        Assert.Equal({"HD7-04|KH7C|1200000|750000|450000"}, Bang("S10F_BC_CongNoPhaiThuTheoChungTu", Chon(dDau, dCuoi, "txtSoPhieu", "HD7-04"), cot))
     End Sub
 
     <Fact>
     Public Sub PhaiThuTheoNhomKH_TongNhom()
         Assert.Equal({"|Nhóm 7A|1100000|1400000|850000|1650000", "KH7A|Khách 7A|1100000|800000|250000|1650000",
                       "KH7B|Khách 7B|0|600000|600000|0", "TỔNG CỘNG:||1100000|1400000|850000|1650000"},
-                     Bang("S10F_BC_CongNoPhaiThuTheoNhomKH", {"MaKH", "TenKH", "DuDK", "PSTang", "PSGiam", "DuCK"}, "cboNhomKH", "N7A"))
+                     Bang("S10F_BC_CongNoPhaiThuTheoNhomKH", Chon(dDau, dCuoi, "cboNhomKH", "N7A"), "MaKH", "TenKH", "DuDK", "PSTang", "PSGiam", "DuCK"))
     End Sub
 
     <Fact>
     Public Sub PhaiTraChiTiet_SoDuDauKyVaCuoiKy()
-        Dim f As Form = KiemThu.MoBaoCao("S10F_BC_CongNoPhaiTraChiTiet", Sub(d) TieuChi(d, dDau, dCuoi, {"cboMaKH", "NCC7A"}))
+        Dim f As Form = MoBaoCao("S10F_BC_CongNoPhaiTraChiTiet", Chon(dDau, dCuoi, "cboMaKH", "NCC7A"))
         Try
             Assert.Equal({"MH7-02|HDMH|1500000|0", "TN7-01|TraHangNCC|0|100000", "C7-02|CKH|0|400000", "TỔNG CỘNG:||1500000|500000"},
-                         Dong(f, {"SoCT", "LoaiCT", "PSTang", "PSGiam"}))
+                         Dong(f, "SoCT", "LoaiCT", "PSTang", "PSGiam"))
             Assert.Equal({2500000D, 3500000D}, {CDec(DieuKhien(f, "txtDauKy").aaText), CDec(DieuKhien(f, "txtCuoiKy").aaText)})
             Assert.Equal("Nhà cung cấp 7A", DieuKhien(f, "lblTenKhach").Text)
         Finally
@@ -138,7 +97,7 @@ Public Class DebtsTests
 
     <Fact>
     Public Sub PhaiTraChoNCC_TungNhaCungCap()
-        Dim kq As String() = Bang("S10F_BC_CongNoPhaiTraChoNCC", {"MaKH", "DuDK", "PSTang", "PSGiam", "DuCK"})
+        Dim kq As String() = Bang("S10F_BC_CongNoPhaiTraChoNCC", Chon(dDau, dCuoi), "MaKH", "DuDK", "PSTang", "PSGiam", "DuCK")
         Assert.Equal({"NCC7A|2500000|1500000|500000|3500000", "NCC7B|0|700000|700000|0"}, kq.Where(Function(s) s.StartsWith("NCC7")).ToArray())
         Assert.StartsWith("TỔNG CỘNG:|", kq.Last())
     End Sub
@@ -147,14 +106,14 @@ Public Class DebtsTests
     <Fact>
     Public Sub PhaiTraTheoChungTu_ConLai()
         Assert.Equal({"MH7-02|NCC7A|1500000|500000|1000000"},
-                     Bang("S10F_BC_CongNoPhaiTraTheoChungTu", {"SoCT", "MaKH", "TongTien", "DaTra", "ConLai"}))
+                     Bang("S10F_BC_CongNoPhaiTraTheoChungTu", Chon(dDau, dCuoi), "SoCT", "MaKH", "TongTien", "DaTra", "ConLai"))
     End Sub
 
     <Fact>
     Public Sub PhaiTraTheoNhomNCC_TongNhom()
         Assert.Equal({"|Nhóm 7A|2500000|1500000|500000|3500000", "NCC7A|Nhà cung cấp 7A|2500000|1500000|500000|3500000",
                       "TỔNG CỘNG:||2500000|1500000|500000|3500000"},
-                     Bang("S10F_BC_CongNoPhaiTraTheoNhomNCC", {"MaKH", "TenKH", "DuDK", "PSTang", "PSGiam", "DuCK"}, "cboNhomKH", "N7A"))
+                     Bang("S10F_BC_CongNoPhaiTraTheoNhomNCC", Chon(dDau, dCuoi, "cboNhomKH", "N7A"), "MaKH", "TenKH", "DuDK", "PSTang", "PSGiam", "DuCK"))
     End Sub
 
     ''' <summary>HD7-00 (June) brings what was owed at 01/07; HD7-04 its amount and deposit; receipts by instalment number.</summary>
@@ -163,6 +122,6 @@ Public Class DebtsTests
         Assert.Equal({"KH7C|Khách 7C||300000|1200000|200000|300000|350000|650000",
                       "KH7C|Khách 7C|HD7-00|300000|0|0|0|100000|200000", "KH7C|Khách 7C|HD7-04|0|1200000|200000|300000|250000|450000",
                       "TỔNG CỘNG:|||300000|1200000|200000|300000|350000|650000"},
-                     Bang("S10F_BC_CongNoTraGop", {"MaKH", "TenKH", "SoCT", "NoDK", "PSTang", "TienCoc", "Lan1", "Lan2", "ConLai"}, "cboMaKH", "KH7C"))
+                     Bang("S10F_BC_CongNoTraGop", Chon(dDau, dCuoi, "cboMaKH", "KH7C"), "MaKH", "TenKH", "SoCT", "NoDK", "PSTang", "TienCoc", "Lan1", "Lan2", "ConLai"))
     End Sub
 End Class

@@ -1,4 +1,3 @@
-Imports System.Globalization
 Imports System.Reflection
 
 ''' <summary>
@@ -8,33 +7,6 @@ Imports System.Reflection
 ''' </summary>
 Public Class DrillDownTests
     Private Shared ReadOnly dDau As New Date(2025, 11, 1), dCuoi As New Date(2025, 11, 30)
-
-    Private Shared Function O2S(ByVal v As Object) As String
-        If v Is Nothing OrElse IsDBNull(v) Then Return ""
-        If TypeOf v Is Decimal OrElse TypeOf v Is Double Then Return CDec(v).ToString("0.###", CultureInfo.InvariantCulture)
-        Return v.ToString()
-    End Function
-
-    ''' <summary>Rows of a grid (from its first data row) as "cell|cell|...".</summary>
-    Private Shared Function Bang(ByVal g As C1.Win.C1FlexGrid.C1FlexGrid, ByVal ParamArray cot As String()) As String()
-        Return Enumerable.Range(g.Rows.Fixed, g.Rows.Count - g.Rows.Fixed).Select(Function(r) String.Join("|", cot.Select(Function(c) O2S(g(r, c))))).ToArray()
-    End Function
-
-    ''' <summary>Rows of a document window's table as "cell|cell|...".</summary>
-    Private Shared Function Dong(ByVal dt As DataTable, ByVal ParamArray cot As String()) As String()
-        Return dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", cot.Select(Function(c) O2S(r(c))))).ToArray()
-    End Function
-
-    ''' <summary>Opens the report from the launcher with the range of November and the named combo codes.</summary>
-    Private Shared Function Mo(ByVal strTenForm As String, ByVal ParamArray ma As String()) As Form
-        Return MoBaoCao(strTenForm, Sub(d)
-                                        If strTenForm <> "S10F_BC_TonKho" Then DieuKhien(d, "dtpTuNgay").aaValue = dDau
-                                        DieuKhien(d, "dtpDenNgay").aaValue = dCuoi
-                                        For i As Integer = 0 To ma.Length - 1 Step 2
-                                            DieuKhien(d, ma(i)).aaValueCode = ma(i + 1)
-                                        Next
-                                    End Sub)
-    End Function
 
     ''' <summary>Selects the (non-node) row whose column cot is gt, double-clicks the grid and returns the one
     ''' window this opened.</summary>
@@ -79,9 +51,9 @@ Public Class DrillDownTests
         Dim truoc As Form() = Application.OpenForms.Cast(Of Form).ToArray()
         Try
             For Each bc As String In {"S10F_BC_CongNoPhaiThuChoKH", "S10F_BC_CongNoPhaiThuTheoNhomKH"}
-                Dim w As Form = NhapDup(Mo(bc, "cboMaKH", "KHDA"), "MaKH", "KHDA")
+                Dim w As Form = NhapDup(MoBaoCao(bc, Chon(dDau, dCuoi, "cboMaKH", "KHDA")), "MaKH", "KHDA")
                 Assert.Equal("S10F_BC_CongNoPhaiThuChiTiet", w.Name)
-                Assert.Equal({"DBS-01|HDBH|450000|0", "DTC-01|TCN|0|200000", "TỔNG CỘNG:||450000|200000"}, Bang(Luoi(w), "SoCT", "LoaiCT", "PSTang", "PSGiam"))
+                Assert.Equal({"DBS-01|HDBH|450000|0", "DTC-01|TCN|0|200000", "TỔNG CỘNG:||450000|200000"}, Dong(w, "SoCT", "LoaiCT", "PSTang", "PSGiam"))
                 w.Close()
             Next
         Finally
@@ -95,10 +67,10 @@ Public Class DrillDownTests
         Dim truoc As Form() = Application.OpenForms.Cast(Of Form).ToArray()
         Try
             For Each bc As String In {"S10F_BC_CongNoPhaiTraChoNCC", "S10F_BC_CongNoPhaiTraTheoNhomNCC"}
-                Dim w As Form = NhapDup(Mo(bc, "cboMaKH", "NCCDA"), "MaKH", "NCCDA")
+                Dim w As Form = NhapDup(MoBaoCao(bc, Chon(dDau, dCuoi, "cboMaKH", "NCCDA")), "MaKH", "NCCDA")
                 Assert.Equal("S10F_BC_CongNoPhaiTraChiTiet", w.Name)
                 Assert.Equal({"DMH-01|HDMH|1100000|0", "DTN-01|TraHangNCC|0|110000", "DCC-01|CCN|0|500000", "TỔNG CỘNG:||1100000|610000"},
-                             Bang(Luoi(w), "SoCT", "LoaiCT", "PSTang", "PSGiam"))
+                             Dong(w, "SoCT", "LoaiCT", "PSTang", "PSGiam"))
                 w.Close()
             Next
         Finally
@@ -111,7 +83,7 @@ Public Class DrillDownTests
     Public Sub CongNoPhaiThuChiTiet_MoHoaDonVaPhieuThu()
         Dim truoc As Form() = Application.OpenForms.Cast(Of Form).ToArray()
         Try
-            KiemTraChungTu(Mo("S10F_BC_CongNoPhaiThuChiTiet", "cboMaKH", "KHDA"),
+            KiemTraChungTu(MoBaoCao("S10F_BC_CongNoPhaiThuChiTiet", Chon(dDau, dCuoi, "cboMaKH", "KHDA")),
                            "DBS-01", GetType(S04_BanHang.S04F_HoaDonBanSi), {"HHDA|KDA|3"},
                            "DTC-01", GetType(S05T_ThuChiTien.S05F_PhieuThuTien), "Phiếu thu tiền mặt DTC-01|TM|200000")
         Finally
@@ -124,7 +96,7 @@ Public Class DrillDownTests
     Public Sub CongNoPhaiTraChiTiet_MoHoaDonTraHangPhieuChi()
         Dim truoc As Form() = Application.OpenForms.Cast(Of Form).ToArray()
         Try
-            KiemTraChungTu(Mo("S10F_BC_CongNoPhaiTraChiTiet", "cboMaKH", "NCCDA"),
+            KiemTraChungTu(MoBaoCao("S10F_BC_CongNoPhaiTraChiTiet", Chon(dDau, dCuoi, "cboMaKH", "NCCDA")),
                            "DMH-01", GetType(S03_MuaHang.S03F_HoaDonMuaHang), {"HHDA|KDA|10"},
                            "DTN-01", GetType(S03_MuaHang.S03F_PhieuTraHangNCC), {"HHDA|KDA|1"},
                            "DCC-01", GetType(S05T_ThuChiTien.S05F_PhieuChiTien), "Phiếu chi tiền gửi ngân hàng DCC-01|NHDA|500000")
@@ -138,12 +110,12 @@ Public Class DrillDownTests
     Public Sub NhatKyBanHangVaMuaHang_MoHoaDon()
         Dim truoc As Form() = Application.OpenForms.Cast(Of Form).ToArray()
         Try
-            Dim f As Form = Mo("S10F_BC_NhatKyBanHang", "cboMaKH", "KHDA")
+            Dim f As Form = MoBaoCao("S10F_BC_NhatKyBanHang", Chon(dDau, dCuoi, "cboMaKH", "KHDA"))
             Dim w As Form = NhapDup(f, "SoPhieuNhap", "DBS-01")
             Assert.IsType(Of S04_BanHang.S04F_HoaDonBanSi)(w)
             Assert.Equal({"HHDA|3|150000|450000"}, Dong(CType(w, ChungTu.frmChungTu).dtLines, "MaHang", "SoLuong", "DonGia", "ThanhTien"))
             w.Close()
-            f = Mo("S10F_BC_NhatKyMuaHang", "cboMaKH", "NCCDA")
+            f = MoBaoCao("S10F_BC_NhatKyMuaHang", Chon(dDau, dCuoi, "cboMaKH", "NCCDA"))
             w = NhapDup(f, "SoPhieuNhap", "DMH-01")
             Assert.IsType(Of S03_MuaHang.S03F_HoaDonMuaHang)(w)
             Assert.Equal({"HHDA|10|100000|1000000"}, Dong(CType(w, ChungTu.frmChungTu).dtLines, "MaHang", "SoLuong", "DonGia", "ThanhTien"))
@@ -161,7 +133,7 @@ Public Class DrillDownTests
     Public Sub TheKho_BayLoaiChungTu_MoDungCuaSo()
         Dim truoc As Form() = Application.OpenForms.Cast(Of Form).ToArray()
         Try
-            KiemTraChungTu(Mo("S10F_BC_TheKho", "cboMaKho", "KDA", "cboMaHang", "HHDA"),
+            KiemTraChungTu(MoBaoCao("S10F_BC_TheKho", Chon(dDau, dCuoi, "cboMaKho", "KDA", "cboMaHang", "HHDA")),
                            "DMH-01", GetType(S03_MuaHang.S03F_HoaDonMuaHang), {"HHDA|KDA|10"},
                            "DTN-01", GetType(S03_MuaHang.S03F_PhieuTraHangNCC), {"HHDA|KDA|1"},
                            "DPN-01", GetType(S01_Kho.S01F_PhieuNhapKho), {"HHDA|KDA|2", "HHDB|KDA|5"},
@@ -180,11 +152,11 @@ Public Class DrillDownTests
     Public Sub NhapXuatTon_MoTheKhoCuaHang()
         Dim truoc As Form() = Application.OpenForms.Cast(Of Form).ToArray()
         Try
-            Dim w As Form = NhapDup(Mo("S10F_BC_NhapXuatTon", "cboMaKho", "KDA"), "MaHang", "HHDA")
+            Dim w As Form = NhapDup(MoBaoCao("S10F_BC_NhapXuatTon", Chon(dDau, dCuoi, "cboMaKho", "KDA")), "MaHang", "HHDA")
             Assert.Equal("S10F_BC_TheKho", w.Name)
             Assert.Equal({"DMH-01|KDA|10|0|10", "DTN-01|KDA|0|1|9", "DPN-01|KDA|2|0|11", "DPX-01|KDA|0|1|10", "DPC-01|KDB|2|0|12",
                           "DPC-01|KDA|0|2|10", "DBS-01|KDA|0|3|7", "DBL-01|KDA|0|1|6", "TỔNG CỘNG:||14|8|6"},
-                         Bang(Luoi(w), "SoCT", "MaKho", "SLNhap", "SLXuat", "SLTon"))
+                         Dong(w, "SoCT", "MaKho", "SLNhap", "SLXuat", "SLTon"))
         Finally
             DongMoi(truoc)
         End Try
@@ -196,15 +168,15 @@ Public Class DrillDownTests
     Public Sub TonKho_KiemKho_LapPhieuNhapVaXuat()
         Dim truoc As Form() = Application.OpenForms.Cast(Of Form).ToArray()
         Try
-            Dim f As Form = Mo("S10F_BC_TonKho", "cboMaKho", "KDA")
+            Dim f As Form = MoBaoCao("S10F_BC_TonKho", Chon(dDau, dCuoi, "cboMaKho", "KDA"))
             Dim g As C1.Win.C1FlexGrid.C1FlexGrid = Luoi(f)
-            Assert.Equal({"HHDA|4|400000", "HHDB|5|100000", "TỔNG CỘNG:|9|500000"}, Bang(g, "MaHang", "SLTon", "TienTon"))
+            Assert.Equal({"HHDA|4|400000", "HHDB|5|100000", "TỔNG CỘNG:|9|500000"}, Dong(g, "MaHang", "SLTon", "TienTon"))
             For Each k As String() In {({"1", "6"}), ({"2", "3"})}
                 Assert.True(g.StartEditing(CInt(k(0)), g.Cols("SLKiemKho").Index, k(1)(0)))
                 Dim tb As TextBox = g.Controls.OfType(Of TextBox)().First()
                 tb.GetType().GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tb, {New KeyEventArgs(Keys.Enter)})
             Next
-            Assert.Equal({"HHDA|6|2", "HHDB|3|-2"}, Bang(g, "MaHang", "SLKiemKho", "SLChenhLech").Take(2).ToArray())
+            Assert.Equal({"HHDA|6|2", "HHDB|3|-2"}, Dong(g, "MaHang", "SLKiemKho", "SLChenhLech").Take(2).ToArray())
             For Each k As Object() In {({"lnkPhieuNhapKho", GetType(S01_Kho.S01F_PhieuNhapKho), "HHDA|KDA|2|100000|200000"}),
                                        ({"lnkPhieuXuatKho", GetType(S01_Kho.S01F_PhieuXuatKho), "HHDB|KDA|2|20000|40000"})}
                 Dim lnk As LinkLabel = CType(DieuKhien(f, CStr(k(0))), LinkLabel)

@@ -10,33 +10,18 @@ Public Class ExportTests
     Private Shared ReadOnly dDau As New Date(2025, 1, 1), dCuoi As New Date(2025, 12, 31)
     Private Const BF As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
 
-    Private Shared Sub Dat(ByVal f As Control, ByVal strTieuChi As String, ByVal dTu As Date, ByVal dDen As Date)
-        If f.Controls.Find("dtpTuNgay", True).Length > 0 Then DieuKhien(f, "dtpTuNgay").aaValue = dTu
-        If f.Controls.Find("dtpDenNgay", True).Length > 0 Then DieuKhien(f, "dtpDenNgay").aaValue = dDen
-        For Each p As String In strTieuChi.Split({";"c}, StringSplitOptions.RemoveEmptyEntries)
-            Dim kv() As String = p.Split("="c)
-            Dim c As Object = DieuKhien(f, kv(0))
-            If kv(0).StartsWith("num") Then
-                c.Value = CDec(kv(1))
-            ElseIf kv(0).StartsWith("rad") Then
-                c.Checked = True
-            Else
-                c.aaValueCode = kv(1)
-            End If
-        Next
-    End Sub
-
     ''' <summary>Opens the report; criteria on the form itself are set and searched with F6.</summary>
     Private Shared Function Mo(ByVal strForm As String, ByVal strTieuChi As String, Optional ByVal dTu As Date = Nothing, Optional ByVal dDen As Date = Nothing) As Form
         If dTu = Nothing Then dTu = dDau : dDen = dCuoi
         Dim bHopThoai As Boolean = False, n As Integer = ThongBao.Count
+        Dim ma As Object() = strTieuChi.Split({";"c, "="c}, StringSplitOptions.RemoveEmptyEntries)
         Dim f As Form = MoBaoCao(strForm, Sub(d)
                                               bHopThoai = True
-                                              Dat(d, strTieuChi, dTu, dDen)
+                                              TieuChi(d, dTu, dDen, ma)
                                           End Sub)
         Assert.Equal(n, ThongBao.Count)
         If Not bHopThoai Then
-            Dat(f, strTieuChi, dTu, dDen)
+            TieuChi(f, dTu, dDen, ma)
             Assert.Null(Bam(NutBam(f, "btnF6")))
         End If
         Return f

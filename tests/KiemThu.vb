@@ -1,3 +1,5 @@
+Imports System.Globalization
+
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
@@ -117,13 +119,75 @@ Public Module KiemThu
         Return CType(DieuKhien(f, "g"), C1.Win.C1FlexGrid.C1FlexGrid)
     End Function
 
-    ''' <summary>The grid's data and total rows as text, one line per row, cells of the named columns joined by |.</summary>
-    Public Function DongLuoi(ByVal g As C1.Win.C1FlexGrid.C1FlexGrid, ByVal ParamArray cot As String()) As List(Of String)
-        Dim kq As New List(Of String)
-        For r As Integer = g.Rows.Fixed To g.Rows.Count - 1
-            Dim dong As Integer = r
-            kq.Add(String.Join("|", cot.Select(Function(c) Convert.ToString(g(dong, c)))))
-        Next
-        Return kq
+    ''' <summary>The grid's rows from its first data row (total rows too), cells of the named columns by O2S joined by |.</summary>
+    Public Function Dong(ByVal g As C1.Win.C1FlexGrid.C1FlexGrid, ByVal ParamArray cot As String()) As String()
+        Return Enumerable.Range(g.Rows.Fixed, g.Rows.Count - g.Rows.Fixed).Select(Function(r) String.Join("|", cot.Select(Function(c) O2S(g(r, c))))).ToArray()
     End Function
+
+    ''' <summary>The rows of the form's grid g.</summary>
+    Public Function Dong(ByVal f As Form, ByVal ParamArray cot As String()) As String()
+        Return Dong(Luoi(f), cot)
+    End Function
+
+    ''' <summary>The rows of a table (a document window's header or lines).</summary>
+    Public Function Dong(ByVal dt As DataTable, ByVal ParamArray cot As String()) As String()
+        Return dt.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", cot.Select(Function(c) O2S(r(c))))).ToArray()
+    End Function
+
+    ''' <summary>A cell as the tests write it: "" for Nothing / DBNull, dates dd/MM, numbers invariant without trailing zeros.</summary>
+    Public Function O2S(ByVal v As Object) As String
+        If v Is Nothing OrElse IsDBNull(v) Then Return ""
+        If TypeOf v Is Date Then Return CDate(v).ToString("dd/MM", CultureInfo.InvariantCulture)
+        Dim t As TypeCode = Convert.GetTypeCode(v)
+        If t >= TypeCode.SByte AndAlso t <= TypeCode.Decimal Then Return CDec(v).ToString("0.###", CultureInfo.InvariantCulture)
+        Return v.ToString()
+    End Function
+
+    ''' <summary>Opens the report with chonTieuChi for its dialog, returns its rows (Dong) and closes it.</summary>
+    Public Function Bang(ByVal strTenForm As String, ByVal chonTieuChi As Action(Of Object), ByVal ParamArray cot As String()) As String()
+        Dim f As Form = MoBaoCao(strTenForm, chonTieuChi)
+        Try
+            Return Dong(f, cot)
+        Finally
+            f.Close()
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Sets the criteria of a dialog (or of a form itself): the dates where it has dtpTuNgay / dtpDenNgay (a date
+    ''' left Nothing is not set), then pairs of (control name, value): txt* take the text, chk* aaChecked, rad*
+    ''' Checked, num* Value, the others (combos) the code.
+    ''' </summary>
+    Public Sub TieuChi(ByVal dlg As Object, ByVal dTu As Date, ByVal dDen As Date, ByVal ParamArray ma As Object())
+        Dim f As Control = CType(dlg, Control)
+        If dTu <> Nothing AndAlso f.Controls.Find("dtpTuNgay", True).Length > 0 Then DieuKhien(f, "dtpTuNgay").aaValue = dTu
+        If dDen <> Nothing AndAlso f.Controls.Find("dtpDenNgay", True).Length > 0 Then DieuKhien(f, "dtpDenNgay").aaValue = dDen
+        For i As Integer = 0 To ma.Length - 1 Step 2
+            Dim strTen As String = CStr(ma(i))
+            Dim c As Object = DieuKhien(f, strTen)
+            Select Case Left(strTen, 3)
+                Case "txt" : c.aaText = CStr(ma(i + 1))
+                Case "chk" : c.aaChecked = CBool(ma(i + 1))
+                Case "rad" : c.Checked = CBool(ma(i + 1))
+                Case "num" : c.Value = CDec(ma(i + 1))
+                Case Else : c.aaValueCode = CStr(ma(i + 1))
+            End Select
+        Next
+    End Sub
+
+    ''' <summary>TieuChi as the answer to a criteria dialog, for MoBaoCao, Bang and TimLai.</summary>
+    Public Function Chon(ByVal dTu As Date, ByVal dDen As Date, ByVal ParamArray ma As Object()) As Action(Of Object)
+        Return Sub(d) TieuChi(d, dTu, dDen, ma)
+    End Function
+
+    ''' <summary>F6 as the user presses it on an open report: the criteria dialog again, answered by chonTieuChi
+    ''' and Nhận; the report reloads.</summary>
+    Public Sub TimLai(ByVal f As Form, ByVal chonTieuChi As Action(Of Object))
+        NutBam(f, "btnF6").PerformClick()
+        Application.DoEvents()
+        Dim dlg As Form = Application.OpenForms.Cast(Of Form).First(Function(x) x.Visible AndAlso x.Name.StartsWith("S10F_BELTEVIK_"))
+        chonTieuChi(dlg)
+        NutBam(dlg, "btnNhan").PerformClick()
+        Application.DoEvents()
+    End Sub
 End Module

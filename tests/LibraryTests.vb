@@ -6,8 +6,7 @@
 Public Class LibraryTests
     Private Shared Function TonKhoK6A(ByVal lg As String, Optional ByVal chonTieuChi As Action(Of Object) = Nothing) As Form
         Return MoBaoCao("S10F_BC_TonKho", Sub(d)
-                                              DieuKhien(d, "dtpDenNgay").aaValue = New Date(2025, 5, 31)
-                                              DieuKhien(d, "cboMaKho").aaValueCode = "K6A"
+                                              TieuChi(d, Nothing, New Date(2025, 5, 31), "cboMaKho", "K6A")
                                               If chonTieuChi IsNot Nothing Then chonTieuChi(d)
                                           End Sub, "", lg)
     End Function
@@ -56,10 +55,7 @@ Public Class LibraryTests
         ChuanBi()
         ChayLenh("REPLACE INTO S00T_PhanQuyen VALUES ('kt_lib','S10F_BC_NhatKyMuaHang','btnF8',0), ('kt_lib','S10F_BC_TonKho','btnF8',0)")
         For Each u As String In {"kt_lib", "kt_lib2"}
-            Dim f As Form = MoBaoCao("S10F_BC_NhatKyMuaHang", Sub(d)
-                                                                  DieuKhien(d, "dtpTuNgay").aaValue = New Date(2025, 5, 1)
-                                                                  DieuKhien(d, "dtpDenNgay").aaValue = New Date(2025, 5, 31)
-                                                              End Sub, u)
+            Dim f As Form = MoBaoCao("S10F_BC_NhatKyMuaHang", Chon(New Date(2025, 5, 1), New Date(2025, 5, 31)), u)
             Try
                 Assert.True(f.Visible)
                 Assert.Equal(u <> "kt_lib", NutBam(f, "btnF8").Enabled)

@@ -1,5 +1,3 @@
-Imports System.Globalization
-
 ''' <summary>
 ''' Revenue, customer returns, sales-line export and birthday reports (issue 5) on tests/data/revenue.sql.
 ''' March 2025: 03/03 HD5-01 (goods 200,000, discount 5,000, VAT 19,500, total 214,500) and restaurant bill HD5-02
@@ -10,52 +8,24 @@ Imports System.Globalization
 Public Class RevenueTests
     Private Shared ReadOnly dDau As New Date(2025, 3, 1), dCuoi As New Date(2025, 3, 31)
 
-    ''' <summary>Grid rows as "cell|cell|..." (numbers invariant without trailing zeros, dates dd/MM).</summary>
-    Private Shared Function Bang(ByVal f As Form, ByVal ParamArray cot As String()) As String()
-        Dim g As C1.Win.C1FlexGrid.C1FlexGrid = Luoi(f)
-        Return Enumerable.Range(g.Rows.Fixed, g.Rows.Count - g.Rows.Fixed).Select(Function(r) String.Join("|", cot.Select(Function(c) O2S(g(r, c))))).ToArray()
-    End Function
-
-    Private Shared Function O2S(ByVal v As Object) As String
-        If v Is Nothing OrElse IsDBNull(v) Then Return ""
-        If TypeOf v Is Date Then Return CDate(v).ToString("dd/MM", CultureInfo.InvariantCulture)
-        If IsNumeric(v) AndAlso Not TypeOf v Is String Then Return CDec(v).ToString("0.###", CultureInfo.InvariantCulture)
-        Return v.ToString()
-    End Function
-
-    Private Shared Sub Ngay(ByVal f As Object, ByVal dTu As Date, ByVal dDen As Date)
-        DieuKhien(f, "dtpTuNgay").aaValue = dTu
-        DieuKhien(f, "dtpDenNgay").aaValue = dDen
-    End Sub
-
-    ''' <summary>F6 of a report with a criteria dialog: the dialog again, answered with Nhận.</summary>
-    Private Shared Sub TimLai(ByVal f As Form, ByVal chon As Action(Of Object))
-        NutBam(f, "btnF6").PerformClick()
-        Application.DoEvents()
-        Dim dlg As Form = Application.OpenForms.Cast(Of Form).First(Function(x) x.Visible AndAlso x.Name.StartsWith("S10F_BELTEVIK_"))
-        chon(dlg)
-        NutBam(dlg, "btnNhan").PerformClick()
-        Application.DoEvents()
-    End Sub
-
     <Fact>
     Public Sub DoanhThuNgay_MotDongMoiNgay_TongMoiCot_F6TimLai()
-        Dim f As Form = MoBaoCao("S10F_BCDoanhThuNgay", Sub(d) Ngay(d, dDau, dCuoi))
+        Dim f As Form = MoBaoCao("S10F_BCDoanhThuNgay", Chon(dDau, dCuoi))
         Dim cot As String() = {"STTu", "NoiDung", "SoHoaDon", "TienHang", "TienThue", "TienCK", "PhiPhucVu", "TongTien"}
         Assert.Equal({"1|03/03/2025|2|320000|29500|15000|5000|339500", "2|10/03/2025|1|50000|4700|3000|0|51700",
-                      "|TỔNG CỘNG:|3|370000|34200|18000|5000|391200"}, Bang(f, cot))
-        TimLai(f, Sub(d) Ngay(d, New Date(2025, 3, 4), dCuoi))
-        Assert.Equal({"1|10/03/2025|1|50000|4700|3000|0|51700", "|TỔNG CỘNG:|1|50000|4700|3000|0|51700"}, Bang(f, cot))
+                      "|TỔNG CỘNG:|3|370000|34200|18000|5000|391200"}, Dong(f, cot))
+        TimLai(f, Chon(New Date(2025, 3, 4), dCuoi))
+        Assert.Equal({"1|10/03/2025|1|50000|4700|3000|0|51700", "|TỔNG CỘNG:|1|50000|4700|3000|0|51700"}, Dong(f, cot))
         f.Close()
     End Sub
 
     <Fact>
     Public Sub DoanhThuNhomTheoNgay_F6_TheoNgay_CoTong()
         Dim f As Form = MoBaoCao("S10F_BCDoanhThuNhomTheoNgay")
-        Ngay(f, dDau, dCuoi)
+        TieuChi(f, dDau, dCuoi)
         NutBam(f, "btnF6").PerformClick()
         Assert.Equal({"03/03|320000|29500|15000|5000|339500", "10/03|50000|4700|3000|0|51700", "|370000|34200|18000|5000|391200"},
-                     Bang(f, "Ngay", "TienHang", "TienThue", "TienCK", "PhiPhucVu", "TongTien"))
+                     Dong(f, "Ngay", "TienHang", "TienThue", "TienCK", "PhiPhucVu", "TongTien"))
         f.Close()
     End Sub
 
@@ -67,7 +37,7 @@ Public Class RevenueTests
         DieuKhien(f, "numThang02").Value = 1 : DieuKhien(f, "numNam02").Value = 2031
         NutBam(f, "btnF6").PerformClick()
         Assert.Equal({"12|2030|30000|3000|0|33000", "1|2031|50000|4500|5000|49500", "||80000|7500|5000|82500"},
-                     Bang(f, "Thang", "Nam", "TienHang", "TienThue", "TienCK", "TongTien"))
+                     Dong(f, "Thang", "Nam", "TienHang", "TienThue", "TienCK", "TongTien"))
         f.Close()
     End Sub
 
@@ -77,7 +47,7 @@ Public Class RevenueTests
         DieuKhien(f, "numNam01").Value = 2030 : DieuKhien(f, "numNam02").Value = 2031
         NutBam(f, "btnF6").PerformClick()
         Assert.Equal({"2030|50000|5000|0|55000", "2031|60000|5500|5000|60500", "|110000|10500|5000|115500"},
-                     Bang(f, "Nam", "TienHang", "TienThue", "TienCK", "TongTien"))
+                     Dong(f, "Nam", "TienHang", "TienThue", "TienCK", "TongTien"))
         f.Close()
     End Sub
 
@@ -85,34 +55,31 @@ Public Class RevenueTests
     ''' cost 190,000 sold - 52,000 returned; expenses only the payment with an expense code (30,000).</summary>
     <Fact>
     Public Sub KetQuaKinhDoanh_CacChiTieu()
-        Dim f As Form = MoBaoCao("S10F_BC_KetQuaKinhDoanh", Sub(d) Ngay(d, dDau, dCuoi))
-        Assert.Equal({"01|375000", "02|113000", "10|262000", "11|138000", "20|124000", "25|30000", "30|94000"}, Bang(f, "MaSo", "SoTien"))
+        Dim f As Form = MoBaoCao("S10F_BC_KetQuaKinhDoanh", Chon(dDau, dCuoi))
+        Assert.Equal({"01|375000", "02|113000", "10|262000", "11|138000", "20|124000", "25|30000", "30|94000"}, Dong(f, "MaSo", "SoTien"))
         f.Close()
     End Sub
 
     <Fact>
     Public Sub TongHopHangXuatTraTuKH_NhomHang_TongNhom_LocKHKho()
-        Dim f As Form = MoBaoCao("S10F_BC_TongHopHangXuatTraTuKH", Sub(d) Ngay(d, dDau, dCuoi))
+        Dim f As Form = MoBaoCao("S10F_BC_TongHopHangXuatTraTuKH", Chon(dDau, dCuoi))
         Dim cot As String() = {"MaNhom", "MaHang", "TenHang", "SoLuong", "DoanhThu", "ThueGTGT", "TienVon", "TongTien"}
         Assert.Equal({"NH5A||Đồ uống 5|3|45000|4500|22000|49500", "NH5A|HH5A|Nước cam 5|2|20000|2000|12000|22000",
                       "NH5A|HH5B|Sinh tố 5|1|25000|2500|10000|27500", "NH5B||Món ăn 5|1|50000|5000|30000|55000",
-                      "NH5B|HH5C|Cơm gà 5|1|50000|5000|30000|55000", "|TỔNG CỘNG:||4|95000|9500|52000|104500"}, Bang(f, cot))
-        TimLai(f, Sub(d)
-                      Ngay(d, dDau, dCuoi)
-                      DieuKhien(d, "cboMaKH").aaValueCode = "KH5B" : DieuKhien(d, "cboMaKho").aaValueCode = "K5"
-                  End Sub)
+                      "NH5B|HH5C|Cơm gà 5|1|50000|5000|30000|55000", "|TỔNG CỘNG:||4|95000|9500|52000|104500"}, Dong(f, cot))
+        TimLai(f, Chon(dDau, dCuoi, "cboMaKH", "KH5B", "cboMaKho", "K5"))
         Assert.Equal({"NH5B||Món ăn 5|1|50000|5000|30000|55000", "NH5B|HH5C|Cơm gà 5|1|50000|5000|30000|55000",
-                      "|TỔNG CỘNG:||1|50000|5000|30000|55000"}, Bang(f, cot))
+                      "|TỔNG CỘNG:||1|50000|5000|30000|55000"}, Dong(f, cot))
         f.Close()
     End Sub
 
     <Fact>
     Public Sub ExportChiTietBanHang_F6_DongHoaDon()
         Dim f As Form = MoBaoCao("S10F_ExportChiTietBanHang")
-        Ngay(f, dDau, dCuoi)
+        TieuChi(f, dDau, dCuoi)
         NutBam(f, "btnF6").PerformClick()
         Assert.Equal({"03/03|HD5-01|HH5A|10|104500", "03/03|HD5-01|HH5C|2|110000", "03/03|HD5-02|HH5B|4|110000", "10/03|HD5-03|HH5A|5|51700"},
-                     Bang(f, "NgayCT", "SoCT", "MaHang", "SoLuong", "TongTien"))
+                     Dong(f, "NgayCT", "SoCT", "MaHang", "SoLuong", "TongTien"))
         f.Close()
     End Sub
 
@@ -123,7 +90,7 @@ Public Class RevenueTests
         Assert.NotNull(f)
         Dim d As Date = Date.Today.AddMonths(1)
         Assert.Equal(New Date(d.Year, d.Month, 1), CDate(DieuKhien(f, "dtpTuNgay").aaValue))
-        Assert.Contains("KH5N", Bang(f, "MaKH"))
+        Assert.Contains("KH5N", Dong(f, "MaKH"))
         f.Close()
     End Sub
 
@@ -136,10 +103,10 @@ Public Class RevenueTests
         Assert.True(f.aaKiemTraDanhSachSinhNhat())
         f.Show()
         Application.DoEvents()
-        Assert.Equal({"KH5C|28/12", "KH5D|05/01"}, Bang(f, "MaKH", "NgaySinh").Where(Function(s) s.StartsWith("KH5")).ToArray())
-        Ngay(f, New Date(2025, 3, 20), New Date(2025, 3, 31))
+        Assert.Equal({"KH5C|28/12", "KH5D|05/01"}, Dong(f, "MaKH", "NgaySinh").Where(Function(s) s.StartsWith("KH5")).ToArray())
+        TieuChi(f, New Date(2025, 3, 20), New Date(2025, 3, 31))
         NutBam(f, "btnF6").PerformClick()
-        Assert.Equal({"KH5B"}, Bang(f, "MaKH").Where(Function(s) s.StartsWith("KH5")).ToArray())
+        Assert.Equal({"KH5B"}, Dong(f, "MaKH").Where(Function(s) s.StartsWith("KH5")).ToArray())
         f.Close()
     End Sub
 End Class

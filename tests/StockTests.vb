@@ -1,5 +1,3 @@
-Imports System.Globalization
-
 ''' <summary>
 ''' Purchase and stock reports (issue 6) on tests/data/stock.sql: May 2025, openings from April 2025.
 ''' Stock of the data: on 1/5 HH6A/K6A 8 (800,000), HH6B/K6A 20 (400,000); in May HH6A/K6A +5 bought
@@ -10,58 +8,13 @@ Imports System.Globalization
 Public Class StockTests
     Private Shared ReadOnly dDau As New Date(2025, 5, 1), dCuoi As New Date(2025, 5, 31)
 
-    ''' <summary>Rows of the grid as "cell|cell|..." (numbers without trailing zeros, invariant), optionally
-    ''' only rows whose first listed column starts with loc.</summary>
-    Private Shared Function Bang(ByVal g As C1.Win.C1FlexGrid.C1FlexGrid, ByVal loc As String, ByVal ParamArray cot As String()) As String()
-        Dim kq As New List(Of String)
-        For r As Integer = g.Rows.Fixed To g.Rows.Count - 1
-            Dim o As Integer = r
-            Dim s As String = String.Join("|", cot.Select(Function(c) O2S(g(o, c))))
-            If loc = "" OrElse s.StartsWith(loc) Then kq.Add(s)
-        Next
-        Return kq.ToArray()
-    End Function
-
-    Private Shared Function O2S(ByVal v As Object) As String
-        If v Is Nothing OrElse IsDBNull(v) Then Return ""
-        If TypeOf v Is Decimal OrElse TypeOf v Is Double Then Return CDec(v).ToString("0.###", CultureInfo.InvariantCulture)
-        If TypeOf v Is Date Then Return CDate(v).ToString("dd/MM", CultureInfo.InvariantCulture)
-        Return v.ToString()
-    End Function
-
-    ''' <summary>Sets the range and the named combo codes / texts / check boxes of a criteria dialog.</summary>
-    Private Shared Sub Chon(ByVal dlg As Object, ByVal dTu As Date, ByVal dDen As Date, ParamArray gt As Object())
-        If dTu <> Nothing Then DieuKhien(dlg, "dtpTuNgay").aaValue = dTu
-        DieuKhien(dlg, "dtpDenNgay").aaValue = dDen
-        For i As Integer = 0 To gt.Length - 1 Step 2
-            Dim c As Object = DieuKhien(dlg, CStr(gt(i)))
-            If TypeOf gt(i + 1) Is Boolean Then
-                c.aaChecked = gt(i + 1)
-            ElseIf CStr(gt(i)).StartsWith("txt") Then
-                c.aaText = gt(i + 1)
-            Else
-                c.aaValueCode = gt(i + 1)
-            End If
-        Next
-    End Sub
-
-    ''' <summary>F6 on an open report: the criteria dialog again, answered with Nhận.</summary>
-    Private Shared Sub TimLai(ByVal f As Form, ByVal chonTieuChi As Action(Of Object))
-        NutBam(f, "btnF6").PerformClick()
-        Application.DoEvents()
-        Dim dlg As Form = Application.OpenForms.Cast(Of Form).First(Function(x) x.Visible AndAlso x.Name.StartsWith("S10F_BELTEVIK_"))
-        chonTieuChi(dlg)
-        NutBam(dlg, "btnNhan").PerformClick()
-        Application.DoEvents()
-    End Sub
-
     <Fact>
     Public Sub NhapMuaNhomTheoNCC_NhomTheoNCC_CoTongNhom()
-        Dim f As Form = MoBaoCao("S10F_BC_NhapMuaNhomTheoNCC", Sub(d) Chon(d, dDau, dCuoi))
+        Dim f As Form = MoBaoCao("S10F_BC_NhapMuaNhomTheoNCC", Chon(dDau, dCuoi))
         Try
             Assert.Equal({"NCC6A||Nhà cung cấp 6A|15|700000", "NCC6A|HH6A|Cà phê 6|5|550000", "NCC6A|HH6C|Đường 6|10|150000",
                           "NCC6B||Nhà cung cấp 6B|10|210000", "NCC6B|HH6B|Sữa 6|10|210000", "|TỔNG CỘNG:||25|910000"},
-                         Bang(Luoi(f), "", "MaKH", "MaHang", "TenHang", "SoLuong", "ThanhTien"))
+                         Dong(f, "MaKH", "MaHang", "TenHang", "SoLuong", "ThanhTien"))
         Finally
             f.Close()
         End Try
@@ -70,14 +23,14 @@ Public Class StockTests
     ''' <summary>Returns to the supplier count negative; F6 with one supplier reloads: 820,000 - 121,000.</summary>
     <Fact>
     Public Sub NhatKyMuaHang_HoaDonVaTraHang_F6LocNCC()
-        Dim f As Form = MoBaoCao("S10F_BC_NhatKyMuaHang", Sub(d) Chon(d, dDau, dCuoi))
+        Dim f As Form = MoBaoCao("S10F_BC_NhatKyMuaHang", Chon(dDau, dCuoi))
         Try
             Dim cot As String() = {"SoPhieuNhap", "LoaiCT", "TienHang", "Thue", "ChiPhi", "TongTien"}
             Assert.Equal({"MH6-01|HDMH|700000|70000|50000|820000", "MH6-02|HDMH|210000|21000|0|231000",
-                          "TN6-01|TraHangNCC|-110000|-11000|0|-121000", "TỔNG CỘNG:||800000|80000|50000|930000"}, Bang(Luoi(f), "", cot))
-            TimLai(f, Sub(d) Chon(d, dDau, dCuoi, "cboMaKH", "NCC6A"))
+                          "TN6-01|TraHangNCC|-110000|-11000|0|-121000", "TỔNG CỘNG:||800000|80000|50000|930000"}, Dong(f, cot))
+            TimLai(f, Chon(dDau, dCuoi, "cboMaKH", "NCC6A"))
             Assert.Equal({"MH6-01|HDMH|700000|70000|50000|820000", "TN6-01|TraHangNCC|-110000|-11000|0|-121000",
-                          "TỔNG CỘNG:||590000|59000|50000|699000"}, Bang(Luoi(f), "", cot))
+                          "TỔNG CỘNG:||590000|59000|50000|699000"}, Dong(f, cot))
         Finally
             f.Close()
         End Try
@@ -85,11 +38,11 @@ Public Class StockTests
 
     <Fact>
     Public Sub TongHopHangNhapMua_TheoMatHang_CoChiPhi()
-        Dim f As Form = MoBaoCao("S10F_BC_TongHopHangNhapMua", Sub(d) Chon(d, dDau, dCuoi))
+        Dim f As Form = MoBaoCao("S10F_BC_TongHopHangNhapMua", Chon(dDau, dCuoi))
         Try
             Assert.Equal({"HH6A|5|110000|550000|50000|600000", "HH6B|10|21000|210000|0|210000", "HH6C|10|15000|150000|0|150000",
                           "TỔNG CỘNG:|25||910000|50000|960000"},
-                         Bang(Luoi(f), "", "MaHang", "SoLuong", "DonGia", "ThanhTien", "ChiPhi", "TongTien"))
+                         Dong(f, "MaHang", "SoLuong", "DonGia", "ThanhTien", "ChiPhi", "TongTien"))
         Finally
             f.Close()
         End Try
@@ -97,9 +50,9 @@ Public Class StockTests
 
     <Fact>
     Public Sub TongHopHangXuatTraNCC_LocNCCVaKho()
-        Dim f As Form = MoBaoCao("S10F_BC_TongHopHangXuatTraNCC", Sub(d) Chon(d, dDau, dCuoi, "cboMaKH", "NCC6A", "cboMaKho", "K6A"))
+        Dim f As Form = MoBaoCao("S10F_BC_TongHopHangXuatTraNCC", Chon(dDau, dCuoi, "cboMaKH", "NCC6A", "cboMaKho", "K6A"))
         Try
-            Assert.Equal({"HH6A|Cà phê 6|1|110000", "TỔNG CỘNG:||1|110000"}, Bang(Luoi(f), "", "MaHang", "TenHang", "SoLuong", "ThanhTien"))
+            Assert.Equal({"HH6A|Cà phê 6|1|110000", "TỔNG CỘNG:||1|110000"}, Dong(f, "MaHang", "TenHang", "SoLuong", "ThanhTien"))
         Finally
             f.Close()
         End Try
@@ -108,12 +61,12 @@ Public Class StockTests
     ''' <summary>Ordered against received through the invoices made on each order.</summary>
     <Fact>
     Public Sub TinhHinhTH_DonHangMua_DatVaThucHien()
-        Dim f As Form = MoBaoCao("S10F_BC_TinhHinhTH_DonHangMua", Sub(d) Chon(d, dDau, dCuoi))
+        Dim f As Form = MoBaoCao("S10F_BC_TinhHinhTH_DonHangMua", Chon(dDau, dCuoi))
         Try
             Assert.Equal({"DHM6-01||Đơn 6A|06/05|18|1030000|15|700000", "DHM6-01|HH6A|Cà phê 6|06/05|8|880000|5|550000",
                           "DHM6-01|HH6C|Đường 6|06/05|10|150000|10|150000", "DHM6-02||Đơn 6B|12/05|10|210000|10|210000",
                           "DHM6-02|HH6B|Sữa 6|12/05|10|210000|10|210000", "|TỔNG CỘNG:|||28|1240000|25|910000"},
-                         Bang(Luoi(f), "", "MaDDH", "MaHang", "TenHang", "NgayGiao", "SLDat", "TienDat", "SLThucHien", "TienThucHien"))
+                         Dong(f, "MaDDH", "MaHang", "TenHang", "NgayGiao", "SLDat", "TienDat", "SLThucHien", "TienThucHien"))
         Finally
             f.Close()
         End Try
@@ -124,25 +77,25 @@ Public Class StockTests
     ''' an item opens its stock card over all warehouses.</summary>
     <Fact>
     Public Sub NhapXuatTon_NhomHang_CoCK_F6_MoTheKho()
-        Dim f As Form = MoBaoCao("S10F_BC_NhapXuatTon", Sub(d) Chon(d, dDau, dCuoi, "chkCoCK", False))
+        Dim f As Form = MoBaoCao("S10F_BC_NhapXuatTon", Chon(dDau, dCuoi, "chkCoCK", False))
         Dim fTheKho As Form = Nothing
         Try
             Dim cot As String() = {"MaNhom", "MaHang", "TenHang", "SLDK", "TienDK", "SLNhap", "TienNhap", "SLXuat", "TienXuat", "SLTon", "TienTon"}
             Assert.Equal({"NH6A||Đồ uống 6|28|1200000|15|810000|7|390000|36|1620000",
                           "NH6A|HH6A|Cà phê 6|8|800000|5|600000|3|310000|10|1090000", "NH6A|HH6B|Sữa 6|20|400000|10|210000|4|80000|26|530000",
                           "NH6B||Nguyên liệu 6|0|0|12|180000|0|0|12|180000", "NH6B|HH6C|Đường 6|0|0|12|180000|0|0|12|180000"},
-                         Bang(Luoi(f), "NH6", cot))
-            TimLai(f, Sub(d) Chon(d, dDau, dCuoi, "cboMaKho", "K6A", "chkCoCK", True))
+                         Dong(f, cot).Where(Function(s) s.StartsWith("NH6")).ToArray())
+            TimLai(f, Chon(dDau, dCuoi, "cboMaKho", "K6A", "chkCoCK", True))
             Dim g As C1.Win.C1FlexGrid.C1FlexGrid = Luoi(f)
             Assert.Equal({"NH6A||Đồ uống 6|28|1200000|15|810000|8|490000|35|1520000",
                           "NH6A|HH6A|Cà phê 6|8|800000|5|600000|4|410000|9|990000", "NH6A|HH6B|Sữa 6|20|400000|10|210000|4|80000|26|530000",
-                          "|TỔNG CỘNG:||28|1200000|15|810000|8|490000|35|1520000"}, Bang(g, "", cot))
+                          "|TỔNG CỘNG:||28|1200000|15|810000|8|490000|35|1520000"}, Dong(g, cot))
             g.Row = 2
             g.GetType().GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {EventArgs.Empty})
             Application.DoEvents()
             fTheKho = Application.OpenForms.Cast(Of Form).First(Function(x) x.Name = "S10F_BC_TheKho")
             Assert.Equal({"MH6-01|5|0|13", "TN6-01|0|1|12", "PCK6-01|3|0|15", "PCK6-01|0|3|12", "BH6-01|0|2|10", "TỔNG CỘNG:|8|6|10"},
-                         Bang(Luoi(fTheKho), "", "SoCT", "SLNhap", "SLXuat", "SLTon"))
+                         Dong(fTheKho, "SoCT", "SLNhap", "SLXuat", "SLTon"))
         Finally
             If fTheKho IsNot Nothing Then fTheKho.Close()
             f.Close()
@@ -153,11 +106,11 @@ Public Class StockTests
     ''' transfer lowers K6A and raises K6B, a cancelled line moves nothing (no HH6B/K6B row).</summary>
     <Fact>
     Public Sub SoChiTietHangHoa_NhapXuatChuyenKho_DoiTonDungChieu()
-        Dim f As Form = MoBaoCao("S10F_BC_SoChiTietHangHoa", Sub(d) Chon(d, dDau, dCuoi))
+        Dim f As Form = MoBaoCao("S10F_BC_SoChiTietHangHoa", Chon(dDau, dCuoi))
         Try
             Assert.Equal({"HH6A|K6A|8|800000|5|600000|4|410000|9|990000", "HH6A|K6B|0|0|3|300000|2|200000|1|100000",
                           "HH6B|K6A|20|400000|10|210000|4|80000|26|530000", "HH6C|K6B|0|0|12|180000|0|0|12|180000"},
-                         Bang(Luoi(f), "HH6", "MaHang", "MaKho", "SLDK", "TienDK", "SLNhap", "TienNhap", "SLXuat", "TienXuat", "SLTon", "TienTon"))
+                         Dong(f, "MaHang", "MaKho", "SLDK", "TienDK", "SLNhap", "TienNhap", "SLXuat", "TienXuat", "SLTon", "TienTon").Where(Function(s) s.StartsWith("HH6")).ToArray())
         Finally
             f.Close()
         End Try
@@ -167,14 +120,14 @@ Public Class StockTests
     ''' 16/5 also May's +5 -1 = 12), then the running balance and the total row.</summary>
     <Fact>
     Public Sub TheKho_TonDauKyTuChungTuTruocKy_SoDuLuyKe()
-        Dim f As Form = MoBaoCao("S10F_BC_TheKho", Sub(d) Chon(d, dDau, dCuoi, "cboMaKho", "K6A", "cboMaHang", "HH6A"))
+        Dim f As Form = MoBaoCao("S10F_BC_TheKho", Chon(dDau, dCuoi, "cboMaKho", "K6A", "cboMaHang", "HH6A"))
         Try
             Assert.Equal(8D, CDec(DieuKhien(f, "txtDauKy").aaText))
             Dim cot As String() = {"SoCT", "LoaiCT", "SLNhap", "SLXuat", "SLTon"}
-            Assert.Equal({"MH6-01|HDMH|5|0|13", "TN6-01|TraHangNCC|0|1|12", "PCK6-01|PCK|0|3|9", "TỔNG CỘNG:||5|4|9"}, Bang(Luoi(f), "", cot))
-            TimLai(f, Sub(d) Chon(d, New Date(2025, 5, 16), dCuoi, "cboMaKho", "K6A", "cboMaHang", "HH6A"))
+            Assert.Equal({"MH6-01|HDMH|5|0|13", "TN6-01|TraHangNCC|0|1|12", "PCK6-01|PCK|0|3|9", "TỔNG CỘNG:||5|4|9"}, Dong(f, cot))
+            TimLai(f, Chon(New Date(2025, 5, 16), dCuoi, "cboMaKho", "K6A", "cboMaHang", "HH6A"))
             Assert.Equal(12D, CDec(DieuKhien(f, "txtDauKy").aaText))
-            Assert.Equal({"PCK6-01|PCK|0|3|9", "TỔNG CỘNG:||0|3|9"}, Bang(Luoi(f), "", cot))
+            Assert.Equal({"PCK6-01|PCK|0|3|9", "TỔNG CỘNG:||0|3|9"}, Dong(f, cot))
         Finally
             f.Close()
         End Try
@@ -184,17 +137,17 @@ Public Class StockTests
     ''' stock of that day.</summary>
     <Fact>
     Public Sub TonKho_TaiNgay_KiemKho()
-        Dim f As Form = MoBaoCao("S10F_BC_TonKho", Sub(d) Chon(d, Nothing, dCuoi, "cboMaKho", "K6A"))
+        Dim f As Form = MoBaoCao("S10F_BC_TonKho", Chon(Nothing, dCuoi, "cboMaKho", "K6A"))
         Try
             Dim g As C1.Win.C1FlexGrid.C1FlexGrid = Luoi(f)
             Dim cot As String() = {"MaHang", "DVT", "SLTon", "TienTon", "SLKiemKho", "SLChenhLech"}
-            Assert.Equal({"HH6A|kg|9|990000||", "HH6B|hộp|26|530000||", "TỔNG CỘNG:||35|1520000||"}, Bang(g, "", cot))
+            Assert.Equal({"HH6A|kg|9|990000||", "HH6B|hộp|26|530000||", "TỔNG CỘNG:||35|1520000||"}, Dong(g, cot))
             Assert.True(g.StartEditing(1, g.Cols("SLKiemKho").Index, "7"c))
             Dim tb As TextBox = g.Controls.OfType(Of TextBox)().First()
             tb.GetType().GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tb, {New KeyEventArgs(Keys.Enter)})
-            Assert.Equal("HH6A|kg|9|990000|7|-2", Bang(g, "", cot)(0))
-            TimLai(f, Sub(d) Chon(d, Nothing, New Date(2025, 5, 15), "cboMaKho", "", "cboMaHang", "HH6A"))
-            Assert.Equal({"HH6A|kg|12|1290000||", "TỔNG CỘNG:||12|1290000||"}, Bang(Luoi(f), "", cot))
+            Assert.Equal("HH6A|kg|9|990000|7|-2", Dong(g, cot)(0))
+            TimLai(f, Chon(Nothing, New Date(2025, 5, 15), "cboMaKho", "", "cboMaHang", "HH6A"))
+            Assert.Equal({"HH6A|kg|12|1290000||", "TỔNG CỘNG:||12|1290000||"}, Dong(f, cot))
         Finally
             f.Close()
         End Try
