@@ -6,7 +6,6 @@ Namespace sg_Sercurity
     Public Class sg_Sercurity
         Private o As sys_ConData.sys_ConData
         Private strUser As String
-        Private lg As String
 
         Public Sub New()
             Me.New(New sys_ConData.sys_ConData, "", "v")
@@ -19,7 +18,6 @@ Namespace sg_Sercurity
         Public Sub New(ByVal o As sys_ConData.sys_ConData, ByVal strUser As String, ByVal lg As String)
             Me.o = o
             Me.strUser = If(strUser, "")
-            Me.lg = lg
         End Sub
 
         Public Sub aaSet_Control(ByVal frm As Form, ByVal lg As String)
