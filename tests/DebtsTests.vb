@@ -75,6 +75,31 @@ Public Class DebtsTests
         Assert.Equal({"HD7-04|KH7C|1200000|750000|450000"}, Bang("S10F_BC_CongNoPhaiThuTheoChungTu", Chon(dDau, dCuoi, "txtSoPhieu", "HD7-04"), cot))
     End Sub
 
+    ''' <summary>"Hiển thị HD đã TT" takes digits only: x, 1, 2 and Backspace typed into it leave "1", and Nhận
+    ''' shows the paid invoice with no message.</summary>
+    <Fact>
+    Public Sub PhaiThuTheoChungTu_OChiNhanSo()
+        Dim strO As String = Nothing, n As Integer = ThongBao.Count
+        Dim f As Form = MoBaoCao("S10F_BC_CongNoPhaiThuTheoChungTu",
+            Sub(d)
+                TieuChi(d, dDau, dCuoi)
+                Dim o As Object = DieuKhien(d, "txtHienThiHD")
+                o.aaText = ""
+                Dim tb As TextBox = CType(o, Control).Controls.OfType(Of TextBox)().First()
+                For Each ch As Char In "x12" & ControlChars.Back
+                    tb.GetType().GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tb, {Message.Create(tb.Handle, &H102, New IntPtr(AscW(ch)), IntPtr.Zero)})
+                Next
+                strO = o.aaText
+            End Sub)
+        Try
+            Assert.Equal("1", strO)
+            Assert.Equal(n, ThongBao.Count)
+            Assert.Contains("HD7-03", Dong(f, "SoCT"))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub PhaiThuTheoNhomKH_TongNhom()
         Assert.Equal({"|Nhóm 7A|1100000|1400000|850000|1650000", "KH7A|Khách 7A|1100000|800000|250000|1650000",

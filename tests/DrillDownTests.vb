@@ -8,15 +8,15 @@ Imports System.Reflection
 Public Class DrillDownTests
     Private Shared ReadOnly dDau As New Date(2025, 11, 1), dCuoi As New Date(2025, 11, 30)
 
-    ''' <summary>Selects the (non-node) row whose column cot is gt, double-clicks the grid and returns the one
-    ''' window this opened.</summary>
+    ''' <summary>Selects the (non-node) row whose column cot is gt, double-clicks the grid (a message box is
+    ''' closed into ThongBao) and returns the one window this opened, or Nothing.</summary>
     Private Shared Function NhapDup(ByVal f As Form, ByVal cot As String, ByVal gt As String) As Form
         Dim g As C1.Win.C1FlexGrid.C1FlexGrid = Luoi(f)
         Dim truoc As Form() = Application.OpenForms.Cast(Of Form).ToArray()
         g.Row = Enumerable.Range(g.Rows.Fixed, g.Rows.Count - g.Rows.Fixed).First(Function(r) O2S(g(r, cot)) = gt AndAlso Not g.Rows(r).IsNode)
-        GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(g, {EventArgs.Empty})
+        ChayVaDongThongBao(Sub() GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(g, {EventArgs.Empty}))
         Application.DoEvents()
-        Return Application.OpenForms.Cast(Of Form).Single(Function(x) Not truoc.Contains(x))
+        Return Application.OpenForms.Cast(Of Form).SingleOrDefault(Function(x) Not truoc.Contains(x))
     End Function
 
     Private Shared Sub DongMoi(ByVal truoc As Form())
@@ -100,6 +100,24 @@ Public Class DrillDownTests
                            "DMH-01", GetType(S03_MuaHang.S03F_HoaDonMuaHang), {"HHDA|KDA|10"},
                            "DTN-01", GetType(S03_MuaHang.S03F_PhieuTraHangNCC), {"HHDA|KDA|1"},
                            "DCC-01", GetType(S05T_ThuChiTien.S05F_PhieuChiTien), "Phiếu chi tiền gửi ngân hàng DCC-01|NHDA|500000")
+        Finally
+            DongMoi(truoc)
+        End Try
+    End Sub
+
+    ''' <summary>The TỔNG CỘNG row (a DataRow with no LoaiCT) of the sales journal and of both ledgers opens
+    ''' nothing and shows no message.</summary>
+    <Fact>
+    Public Sub DongTongCong_KhongMoGiKhongBaoLoi()
+        Dim truoc As Form() = Application.OpenForms.Cast(Of Form).ToArray()
+        Try
+            For Each k As String() In {({"S10F_BC_NhatKyBanHang", "KHDA", "SoPhieuNhap"}), ({"S10F_BC_CongNoPhaiThuChiTiet", "KHDA", "SoCT"}),
+                                       ({"S10F_BC_CongNoPhaiTraChiTiet", "NCCDA", "SoCT"})}
+                Dim f As Form = MoBaoCao(k(0), Chon(dDau, dCuoi, "cboMaKH", k(1)))
+                Dim n As Integer = ThongBao.Count
+                Assert.Null(NhapDup(f, k(2), "TỔNG CỘNG:"))
+                Assert.Equal(n, ThongBao.Count)
+            Next
         Finally
             DongMoi(truoc)
         End Try

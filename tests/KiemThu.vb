@@ -18,6 +18,8 @@ Public Module KiemThu
     ''' <summary>Builds the database from nothing (db/start.sh) and loads tests/data/*.sql, once per run.</summary>
     Public Sub ChuanBi()
         If bDaChuanBi Then Return
+        ' An exception the forms leave unhandled fails the test instead of waiting in Mono's error window.
+        Application.SetUnhandledExceptionMode(UnhandledExceptionMode.ThrowException)
         Dim p As Process = Process.Start(New ProcessStartInfo("bash", "db/start.sh") With {.WorkingDirectory = ThuMucGoc, .UseShellExecute = False})
         p.WaitForExit()
         If p.ExitCode <> 0 Then Throw New Exception("db/start.sh failed")
@@ -85,7 +87,7 @@ Public Module KiemThu
     End Function
 
     ''' <summary>Runs viec while a timer closes any message box (so none blocks the run) and runs moiLan on each tick.</summary>
-    Private Sub ChayVaDongThongBao(ByVal viec As Action, Optional ByVal moiLan As Action = Nothing)
+    Public Sub ChayVaDongThongBao(ByVal viec As Action, Optional ByVal moiLan As Action = Nothing)
         Dim t As New Timer With {.Interval = 50}
         AddHandler t.Tick, Sub()
                                For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()

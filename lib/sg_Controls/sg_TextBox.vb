@@ -3,7 +3,7 @@ Namespace sg_Controls
     Public Class sg_TextBox
         Inherits sg_CoNhan
 
-        Private txt As New TextBox
+        Private WithEvents txt As New TextBox
 
         Public Property aaCustomFormat As String
         Public Property aaDecimalPoint As Boolean
@@ -14,6 +14,13 @@ Namespace sg_Controls
 
         Public Sub New()
             ThemNhap(txt)
+        End Sub
+
+        ''' <summary>aaOnlyNumber: ô chỉ nhận chữ số (và dấu thập phân khi aaDecimalPoint); phím điều khiển vẫn nhận.</summary>
+        Private Sub txt_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles txt.KeyPress
+            If Not aaOnlyNumber OrElse Char.IsControl(e.KeyChar) OrElse (e.KeyChar >= "0"c AndAlso e.KeyChar <= "9"c) Then Exit Sub
+            If aaDecimalPoint AndAlso e.KeyChar.ToString = Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator Then Exit Sub
+            e.Handled = True
         End Sub
 
         Public Property aaText() As String

@@ -357,7 +357,7 @@ Namespace C1.Win.C1FlexGrid
                     If dr.RowState = DataRowState.Deleted Then Continue For
                     Dim r As New Row(Me, RowList, ColList.Count) With {.DataRow = dr}
                     For c As Integer = 0 To dt.Columns.Count - 1
-                        r.Data(c + 1) = If(IsDBNull(dr(c)), Nothing, dr(c))
+                        r.Data(c + 1) = dr(c)
                     Next
                     RowList.Add(r)
                 Next
@@ -375,7 +375,7 @@ Namespace C1.Win.C1FlexGrid
             Return c.Index
         End Function
 
-        ''' <summary>Cell value; empty cells give Nothing.</summary>
+        ''' <summary>Cell value; an empty cell gives Nothing, or DBNull on a bound row as its DataRow holds it.</summary>
         Default Public Property Item(ByVal row As Integer, ByVal colName As String) As Object
             Get
                 Return RowList(row).Data(ColIndex(colName))
@@ -387,8 +387,13 @@ Namespace C1.Win.C1FlexGrid
 
         ''' <summary>Writes a cell and, on a bound row, its DataRow too, as a bound grid does.</summary>
         Private Sub GhiO(ByVal row As Integer, ByVal col As Integer, ByVal value As Object)
-            RowList(row).Data(col) = If(IsDBNull(value), Nothing, value)
-            If RowList(row).DataRow IsNot Nothing Then RowList(row).DataRow(col - 1) = If(value Is Nothing, DBNull.Value, value)
+            Dim dr As DataRow = RowList(row).DataRow
+            If dr Is Nothing Then
+                RowList(row).Data(col) = If(IsDBNull(value), Nothing, value)
+            Else
+                dr(col - 1) = If(value Is Nothing, DBNull.Value, value)
+                RowList(row).Data(col) = dr(col - 1)
+            End If
             Changed()
         End Sub
 
@@ -452,7 +457,7 @@ Namespace C1.Win.C1FlexGrid
                         at -= 1
                     Loop
                     node = New Row(Me, RowList, ColList.Count) With {.mIsNode = True, .Level = level, .GroupOn = groupOn}
-                    Dim text As String = If(String.IsNullOrEmpty(caption), CStr(If(key, "")), String.Format(caption, key))
+                    Dim text As String = If(String.IsNullOrEmpty(caption), Convert.ToString(key), String.Format(caption, key))
                     Dim capCol As Integer = If(byKey, groupOn, If(Tree.Column >= Cols.Fixed AndAlso Tree.Column < ColList.Count, Tree.Column, Cols.Fixed))
                     If capCol < ColList.Count Then node.Data(capCol) = text
                     RowList.Insert(at, node)
