@@ -180,7 +180,7 @@ Public Class S10F_BCChiTietHangBanTheoNhomHang
                 dtFind = dtDuLieu.Copy
                 DoDLVaoLuoi()
             Catch ex As Exception
-                Me.Close()
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
             End Try
         End If
     End Sub
@@ -307,6 +307,7 @@ Public Class S10F_BCChiTietHangBanTheoNhomHang
                 g.Item(g.Rows.Count - 1, "SoLuong") = sys_Utility.sys_Utility.Sum_Col(dtFind, "SoLuong")
                 g.Item(g.Rows.Count - 1, "DoanhThu") = sys_Utility.sys_Utility.Sum_Col(dtFind, "DoanhThu")
                 g.Item(g.Rows.Count - 1, "ChietKhau") = sys_Utility.sys_Utility.Sum_Col(dtFind, "ChietKhau")
+                g.Item(g.Rows.Count - 1, "ChietKhau2") = sys_Utility.sys_Utility.Sum_Col(dtFind, "ChietKhau2")
                 g.Item(g.Rows.Count - 1, "ThueGTGT") = sys_Utility.sys_Utility.Sum_Col(dtFind, "ThueGTGT")
                 g.Item(g.Rows.Count - 1, "TienVon") = sys_Utility.sys_Utility.Sum_Col(dtFind, "TienVon")
                 g.Item(g.Rows.Count - 1, "TongTien") = sys_Utility.sys_Utility.Sum_Col(dtFind, "TongTien")
@@ -338,7 +339,7 @@ Public Class S10F_BCChiTietHangBanTheoNhomHang
                 g.StartEditing(1, 1)
             End If
         Catch ex As Exception
-
+            MsgBox("Không hiển thị được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thông Báo")
         End Try
     End Sub
 #End Region
@@ -382,6 +383,7 @@ Public Class S10F_BCChiTietHangBanTheoNhomHang
             Dim v As New POSReport.frmReport(ds, "S10F_BCChiTietHangBanTheoNhomHang", o, lg)
             v.Show()
         Catch ex As Exception
+            MessageBox.Show("Lỗi: " & vbCrLf & ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
     End Sub

@@ -9,12 +9,12 @@ Public Class SalesTests
 
     <Fact>
     Public Sub ChiTietHangBanTheoNhomHang_NhomChaNhomHang()
-        ' a group without parent (N4H3) is its own parent; ChietKhau2 has subtotals only, TienVon the total only
+        ' a group without parent (N4H3) is its own parent; TienVon has the total only
         Assert.Equal({"|Nhóm hàng 4-3|3|240000|0||240000", "|Nhóm hàng 4-3|3|240000|0||240000", "HH4D|Hàng 4D|3|240000|0|150000|240000",
                       "|Nhóm cha 4|21|2500000|20000||2673000", "|Nhóm hàng 4-1|16|1500000|0||1595000",
                       "HH4A|Hàng 4A|14|1400000|0|840000|1485000", "HH4B|Hàng 4B|2|100000|0|60000|110000",
                       "|Nhóm hàng 4-2|5|1000000|20000||1078000", "HH4C|Hàng 4C|5|1000000|20000|750000|1078000",
-                      "TỔNG CỘNG:||24|2740000||1800000|2913000"},
+                      "TỔNG CỘNG:||24|2740000|20000|1800000|2913000"},
                      Bang("S10F_BCChiTietHangBanTheoNhomHang", Chon(dDau, dCuoi), "MaHang", "TenHang", "SoLuong", "DoanhThu", "ChietKhau2", "TienVon", "TongTien"))
     End Sub
 
