@@ -127,7 +127,8 @@ Public Class S10F_BCDoanhThuNgay
                 dtFind = dtDuLieu.Copy
                 DoDLVaoLuoi()
             Catch ex As Exception
-                Me.Close()
+                fClose = True
+                If Me.IsHandleCreated Then Me.Close()
             End Try
         End If
     End Sub
