@@ -217,7 +217,7 @@ Public Class S10F_BCDoanhThuNhomTheoNam
     Private Sub PrintBC()
         Try
             ' This local dtFind shadows the field. The report gets one row whose TuNgay and
-            ' DenNgay remain null.
+            ' DenNgay hold the first and last day of the selected year range.
             Dim dtFind As New DataTable
             Dim dt1 As DataTable
             Dim ds As New DataSet
@@ -233,6 +233,8 @@ Public Class S10F_BCDoanhThuNhomTheoNam
             dtFind.Columns.Add("TuNgay", Type.GetType("System.DateTime"))
             dtFind.Columns.Add("DenNgay", Type.GetType("System.DateTime"))
             Dim dr = dtFind.NewRow()
+            dr.Item("TuNgay") = New Date(CInt(numNam01.Value), 1, 1)
+            dr.Item("DenNgay") = New Date(CInt(numNam02.Value), 12, 31)
             dtFind.Rows.Add(dr)
             dtFind.TableName = "dtFind"
 
