@@ -226,6 +226,8 @@ Public Class S10F_BCDoanhThuNhomTheoThang
             dt1.Columns.Add("TuNgay", Type.GetType("System.DateTime"))
             dt1.Columns.Add("DenNgay", Type.GetType("System.DateTime"))
             Dim dr As DataRow = dt1.NewRow()
+            dr("TuNgay") = New DateTime(CInt(numNam01.Value), CInt(numThang01.Value), 1)
+            dr("DenNgay") = New DateTime(CInt(numNam02.Value), CInt(numThang02.Value), 1).AddMonths(1).AddDays(-1)
             dt1.Rows.Add(dr)
             dt1.TableName = "dtFind"
             Dim dtReport As New DataSet
