@@ -165,7 +165,7 @@ Public Class S10F_BCTongHopNhaHang
                 DoDLVaoLuoi()
             Catch ex As Exception
                 ' GetList has already shown its message, so any failure just closes the form.
-                Me.Close()
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
                 Exit Sub
             End Try
         End If
@@ -229,7 +229,7 @@ Public Class S10F_BCTongHopNhaHang
             Dim CKCol As Integer = g.Cols("CK").Index
             ' CKTienHang is optional in the result. A value of -1 skips its subtotals at both
             ' levels.
-            Dim CKTienHang As Integer = IIf(dtFind.Columns.IndexOf("CKTienHang") > 0, g.Cols("CKTienHang").Index, -1)
+            Dim CKTienHang As Integer = If(dtFind.Columns.IndexOf("CKTienHang") > 0, g.Cols("CKTienHang").Index, -1)
             Dim TamTinhCol As Integer = g.Cols("TamTinh").Index
             Dim CKBanCol As Integer = g.Cols("CKBan").Index
             Dim PhucVuCol As Integer = g.Cols("PhucVu").Index
