@@ -34,6 +34,7 @@ Public Class S10F_BC_BKChungTuTheoMaPhi
             FormatNumExcel = dm2.GetThamSoHeThong("FormatNumExcel")
             formatNumReport = dm2.GetThamSoHeThong("FormatNumReport")
         Catch ex As Exception
+            MsgBox("Lỗi: " & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Me.Close()
             Exit Sub
 
@@ -248,6 +249,8 @@ Public Class S10F_BC_BKChungTuTheoMaPhi
                 g.StartEditing(1, 1)
             End If
         Catch ex As Exception
+            g.Redraw = True
+            MsgBox("Không hiển thị được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
 
         End Try
     End Sub
@@ -307,6 +310,7 @@ Public Class S10F_BC_BKChungTuTheoMaPhi
             Dim fShowReports As New POSReport.frmReport(dsReport, "S10F_BC_BKChungTuTheoMaPhi", o, lg)
             fShowReports.Show()
         Catch ex As Exception
+            MsgBox("Không in được báo cáo." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
 
         End Try
     End Sub
