@@ -173,7 +173,7 @@ Public Class S10F_BC_BanHangNhomTheoKH
                 DoDLVaoLuoi()
             Catch ex As Exception
                 ' A failed query closes the whole form, after GetList has shown its own message.
-                Me.Close()
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
             End Try
         End If
     End Sub
