@@ -204,7 +204,11 @@ Public Class S10F_BC_ChiPhiNhomTheoPB
 
 
             Catch ex As Exception
-                Me.Close()
+                If Me.IsHandleCreated Then
+                    Me.Close()
+                Else
+                    fClose = True
+                End If
             End Try
         End If
     End Sub
@@ -333,7 +337,8 @@ Public Class S10F_BC_ChiPhiNhomTheoPB
 
 
         Catch ex As Exception
-
+            g.Redraw = True
+            MessageBox.Show("Lỗi: " & vbCrLf & ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
@@ -383,7 +388,7 @@ Public Class S10F_BC_ChiPhiNhomTheoPB
 
             aa.Show()
         Catch ex As Exception
-
+            MessageBox.Show("Lỗi: " & vbCrLf & ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 End Class
