@@ -40,6 +40,7 @@ Public Class S10F_BC_ChiTietBanHangPTLaiLo
             FormatNumExcel = dm2.GetThamSoHeThong("FormatNumExcel")
             formatNumReport = dm2.GetThamSoHeThong("FormatNumReport")
         Catch ex As Exception
+            MessageBox.Show("Lỗi: " & vbCrLf & ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Me.Close()
         End Try
     End Sub
@@ -240,6 +241,8 @@ Public Class S10F_BC_ChiTietBanHangPTLaiLo
             g.Redraw = True
             If dtFind.Rows.Count > 0 Then g.StartEditing(1, 1)
         Catch ex As Exception
+            g.Redraw = True
+            MessageBox.Show("Lỗi: " & vbCrLf & ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
     Private Sub PrintBC()
@@ -289,6 +292,7 @@ Public Class S10F_BC_ChiTietBanHangPTLaiLo
             Dim rpt As New POSReport.frmReport(dsData, "S10F_BC_ChiTietBanHangPTLaiLo", o, lg)
             rpt.Show()
         Catch ex As Exception
+            MessageBox.Show("Lỗi: " & vbCrLf & ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
     End Sub
