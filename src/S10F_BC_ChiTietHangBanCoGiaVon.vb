@@ -22,6 +22,7 @@ Partial Class S10F_BC_ChiTietHangBanCoGiaVon
             FormatNumExcel = dm2.GetThamSoHeThong("FormatNumExcel")
             formatNumReport = dm2.GetThamSoHeThong("FormatNumReport")
         Catch ex As Exception
+            MessageBox.Show("Lỗi: " & vbCrLf & ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Me.Close()
         End Try
 
@@ -290,6 +291,7 @@ Partial Class S10F_BC_ChiTietHangBanCoGiaVon
                 If dtFind.Rows.Count > 0 Then .StartEditing(1, 1)
             End With
         Catch ex As Exception
+            MessageBox.Show("Lỗi: " & vbCrLf & ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
@@ -338,7 +340,7 @@ Partial Class S10F_BC_ChiTietHangBanCoGiaVon
             Dim frm As New POSReport.frmReport(dsReport, "S10F_BC_ChiTietHangBanCoGiaVon", o, lg)
             frm.Show()
         Catch ex As Exception
-
+            MessageBox.Show("Lỗi: " & vbCrLf & ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
