@@ -239,6 +239,8 @@ Public Class S10F_BC_CongNoPhaiThuChoKH
             ' Row 1 is the first data row under the fixed header row.
             If dtFind.Rows.Count > 0 Then g.StartEditing(1, 1)
         Catch ex As Exception
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
+            Throw
         End Try
     End Sub
 
@@ -294,6 +296,7 @@ Public Class S10F_BC_CongNoPhaiThuChoKH
     Private Sub g_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles g.DoubleClick
         Try
             If g Is Nothing Then Exit Sub
+            If dtFind IsNot Nothing AndAlso dtFind.Rows.Count > 0 AndAlso g.Row = g.Rows.Count - 1 Then Exit Sub
             ' This opens the statement for the customer code in the current grid row, over the
             ' same date range as this report.
             Dim f As New S10F_BC_CongNoPhaiThuChiTiet(o, sec, lg, strUser, g(g.Row, "MaKH"), dTuNgay, dDenNgay)
