@@ -121,7 +121,7 @@ Public Class S10F_BC_CongNoPhaiThuTheoNhomKH
         Catch ex As Exception
             Me.Cursor = Cursors.Default
             ' The same teardown as the normal path runs after a failure.
-            tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
+            If tmp IsNot Nothing Then tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
             MessageBox.Show("Lỗi: " & vbCrLf & ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
@@ -306,6 +306,7 @@ Public Class S10F_BC_CongNoPhaiThuTheoNhomKH
             If g Is Nothing Then Exit Sub
             ' Node rows are group subtotals and have no single customer to open.
             If g.Rows(g.Row).IsNode Then Exit Sub
+            If dtFind IsNot Nothing AndAlso dtFind.Rows.Count > 0 AndAlso g.Row = g.Rows.Count - 1 Then Exit Sub
             Dim frm As New S10_BaoCao.S10F_BC_CongNoPhaiThuChiTiet(o, sec, lg, strUser, CStr(g(g.Row, "MaKH")), dTuNgay, dDenNgay)
             CheckFormIsLoad(frm)
         Catch ex As Exception
