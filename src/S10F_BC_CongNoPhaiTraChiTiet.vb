@@ -224,6 +224,8 @@ Public Class S10F_BC_CongNoPhaiTraChiTiet
     Private Sub btnF6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Assigning the WithEvents field moves the aaEventFinding handler to this new instance.
         ' Results arrive later through that event, since Show does not block.
+        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
+        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
         aaEventFinding = New S10F_BELTEVIK_CongNoPhaiTraChiTiet(2, o, sec, lg)
         aaEventFinding.Show()
 
@@ -330,7 +332,8 @@ Public Class S10F_BC_CongNoPhaiTraChiTiet
             lblTenKhach.Text = dtKH.Rows(0).Item("TenKH")
 
         Catch ex As Exception
-
+            g.Redraw = True
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
         End Try
 
 
