@@ -34,6 +34,7 @@ Public Class S10F_BC_CongNoPhaiTraChoNCC
 
             formatNumReport = dm2.GetThamSoHeThong("FormatNumReport")
         Catch ex As Exception
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Me.Close()
         End Try
     End Sub
@@ -218,6 +219,8 @@ Public Class S10F_BC_CongNoPhaiTraChoNCC
             g.Redraw = True
             If dtFind.Rows.Count > 0 Then g.StartEditing(1, 1)
         Catch ex As Exception
+            g.Redraw = True
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
         End Try
 
 
@@ -275,8 +278,8 @@ Public Class S10F_BC_CongNoPhaiTraChoNCC
     Private Sub g_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles g.DoubleClick
         Try
             If g Is Nothing Then Exit Sub
-            ' MaKH is read from the current row. On the total row this passes the total label as
-            ' the code.
+            ' MaKH is read from the current row. The total row, always the last data row, is skipped.
+            If g.Row >= g.Rows.Fixed AndAlso g.Row = g.Rows.Count - 1 Then Exit Sub
             Dim frm As New S10F_BC_CongNoPhaiTraChiTiet(o, sec, lg, strUser, CStr(g(g.Row, "MaKH")), dTuNgay, dDenNgay)
             CheckFormIsLoad(frm)
         Catch ex As Exception
