@@ -121,8 +121,10 @@ Public Class S10F_BC_CongNoPhaiTraTheoChungTu
                 dtFind = dtDuLieu.Copy
                 DoDLVaoLuoi()
             Catch ex As Exception
-                ' GetList has already shown its message, so any failure here just closes the form.
-                Me.Close()
+                ' GetList has already shown its message, so any failure here closes the form, or
+                ' marks it for Load to close when it is not yet shown.
+                fClose = True
+                If Me.Visible Then Me.Close()
             End Try
         End If
     End Sub
