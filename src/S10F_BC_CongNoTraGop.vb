@@ -133,7 +133,7 @@ Public Class S10F_BC_CongNoTraGop
             Cursor = Cursors.Default
         Catch ex As Exception
             Cursor = Cursors.Default
-            tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
+            If tmp IsNot Nothing Then tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
             MessageBox.Show("Lỗi: " & vbCrLf & ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
@@ -160,7 +160,11 @@ Public Class S10F_BC_CongNoTraGop
                 dtFind = dtDuLieu.Copy
                 Call DoDLVaoLuoi()
             Catch ex As Exception
-                Me.Close()
+                If Me.IsHandleCreated Then
+                    Me.Close()
+                Else
+                    fClose = True
+                End If
             End Try
         End If
     End Sub
