@@ -154,7 +154,11 @@ Public Class S10F_BC_DoanhSoTheoNVKD
                 DoDLVaoLuoi()
             Catch ex As Exception
                 ' Any load failure closes the form, including the exception rethrown by GetList.
-                Me.Close()
+                If Me.IsHandleCreated Then
+                    Me.Close()
+                Else
+                    fClose = True
+                End If
             End Try
         End If
     End Sub
