@@ -42,6 +42,7 @@ Public Class S10F_BC_NhatKyBanHang
             FormatNumExcel = dm2.GetThamSoHeThong("FormatNumExcel")
             formatNumReport = dm2.GetThamSoHeThong("FormatNumReport")
         Catch ex As Exception
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Me.Close()
         End Try
     End Sub
@@ -193,7 +194,7 @@ Public Class S10F_BC_NhatKyBanHang
             Dim dtTmp As DataTable = o.ExecCommand_ReturnTable(o.Get_NewCommand())
             Return dtTmp
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' The error is rethrown so the search handler's Catch closes the form.
             Throw ex
         End Try
