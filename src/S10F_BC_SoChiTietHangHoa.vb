@@ -41,6 +41,7 @@ Public Class S10F_BC_SoChiTietHangHoa
             FormatNumExcel = dm2.GetThamSoHeThong("FormatNumExcel")
             formatNumReport = dm2.GetThamSoHeThong("FormatNumReport")
         Catch ex As Exception
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Me.Close()
         End Try
     End Sub
@@ -142,7 +143,8 @@ Public Class S10F_BC_SoChiTietHangHoa
                 dtFind = dtDuLieu.Copy()
                 DoDLVaoLuoi()
             Catch ex As Exception
-                Me.Close()
+                fClose = True
+                If Me.Visible Then Me.Close()
             End Try
         End If
     End Sub
@@ -221,6 +223,8 @@ Public Class S10F_BC_SoChiTietHangHoa
             g.Redraw = True
             If dtFind.Rows.Count > 0 Then g.StartEditing(1, 1, ControlChars.NullChar)
         Catch ex As Exception
+            g.Redraw = True
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
         End Try
     End Sub
 
