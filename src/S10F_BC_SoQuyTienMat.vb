@@ -144,8 +144,8 @@ Public Class S10F_BC_SoQuyTienMat
                 dtFind = dtDuLieu.Copy
                 DoDLVaoLuoi()
             Catch ex As Exception
-                ' GetList has already shown its own message, so a failed load just closes the
-                ' form.
+                ' GetList and DoDLVaoLuoi have already shown their own messages, so a failed load
+                ' just closes the form.
                 Me.Close()
             End Try
         End If
@@ -242,6 +242,8 @@ Public Class S10F_BC_SoQuyTienMat
             g.Redraw = True
             If dtFind.Rows.Count > 0 Then g.StartEditing(1, 1)
         Catch ex As Exception
+            MsgBox("Không lấy được dữ liệu." & vbNewLine & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
+            Throw
         End Try
     End Sub
     Private Sub PrintBC()
