@@ -266,6 +266,7 @@ Public Class S10F_BC_SoQuyTienNH
             lblMaNH.Text = strHinhThuc
             lblTenNH.Text = strTenHinhThuc
         Catch ex As Exception
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
         End Try
     End Sub
 
