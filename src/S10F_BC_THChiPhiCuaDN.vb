@@ -235,7 +235,7 @@ Public Class S10F_BC_THChiPhiCuaDN
                 g.StartEditing(Row:=1, Col:=1)
             End If
         Catch ex As Exception
-
+            MsgBox("Không đổ được dữ liệu vào lưới." & vbNewLine & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
         End Try
     End Sub
     Private Sub PrintBC()
@@ -275,7 +275,7 @@ Public Class S10F_BC_THChiPhiCuaDN
             Dim frm As New POSReport.frmReport(ds, "S10F_BC_THChiPhiCuaDN", o, lg)
             frm.Show()
         Catch ex As Exception
-
+            MessageBox.Show("Lỗi: " & vbNewLine & ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
