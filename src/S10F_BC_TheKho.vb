@@ -274,9 +274,9 @@ Public Class S10F_BC_TheKho
             dtKho = GetInfoKhoHang(strMaKho)
             lblMaHang.Text = strMaHang
             lblTenHang.Text = dtHangHoa.Rows(0).Item("TenHang")
-            lblKho.Text = dtKho.Rows(0).Item("TenKho")
+            If dtKho.Rows.Count > 0 Then lblKho.Text = dtKho.Rows(0).Item("TenKho")
         Catch ex As Exception
-
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
         End Try
     End Sub
     Private Sub PrintBC()
