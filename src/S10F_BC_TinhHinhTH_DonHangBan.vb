@@ -277,7 +277,8 @@ Partial Public Class S10F_BC_TinhHinhTH_DonHangBan
                 g.StartEditing(1, 1)
             End If
         Catch ex As Exception
-
+            g.Redraw = True
+            MsgBox("Lỗi:" & ex.Message, , "Thong Bao")
         End Try
     End Sub
 
