@@ -151,7 +151,7 @@ Public Class S10F_BC_TonKho
 
             Catch ex As Exception
                 ' If loading fails the form closes. GetList has already shown the error.
-                Me.Close()
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
             End Try
             Exit Sub
         End If
@@ -322,7 +322,7 @@ Public Class S10F_BC_TonKho
                     nRow("TenKho") = strTenKho
                     nRow("SoLuong") = dr("SLChenhLech")
                     ' The unit cost is the average on-hand cost. For example, 500000 / 10 = 50000.
-                    nRow("GiaVon") = dr("TienTon") / dr("SLTon")
+                    nRow("GiaVon") = If(dr("SLTon") = 0, 0, dr("TienTon") / dr("SLTon"))
                     nRow("ThanhTien") = nRow("SoLuong") * nRow("GiaVon")
                     nRow("GhiChu") = ""
                     nRow("LoaiNX") = 0
@@ -381,15 +381,15 @@ Public Class S10F_BC_TonKho
 
     Private Sub g_AfterEdit(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RowColEventArgs) Handles g.AfterEdit
         ' Row 0 is the header row.
-        If g.Row <= 0 Then Exit Sub
+        If g.Row <= 0 OrElse g.Row = g.Rows.Count - 1 Then Exit Sub
 
         If g.Cols(g.Col).Name.ToLower = "SLKiemKho".ToLower Then
             Try
                 ' The difference is counted minus on hand, for example 12 - 10 = 2. If a cell is
-                ' empty or not a number, the difference is left unchanged.
+                ' empty or not a number, the difference is cleared.
                 g(g.Row, "SLChenhLech") = g(g.Row, "SLKiemKho") - g(g.Row, "SLTon")
             Catch ex As Exception
-
+                g(g.Row, "SLChenhLech") = DBNull.Value
             End Try
         End If
     End Sub

@@ -181,7 +181,7 @@ Public Class DrillDownTests
     End Sub
 
     ''' <summary>Stock count in KDA: HHDA counted 6 of 4 gives a receipt line of 2, HHDB counted 3 of 5 an
-    ''' issue line of 2, both at the average cost on hand.</summary>
+    ''' issue line of 2, both at the average cost on hand; the total row and a cleared count give none.</summary>
     <Fact>
     Public Sub TonKho_KiemKho_LapPhieuNhapVaXuat()
         Dim truoc As Form() = Application.OpenForms.Cast(Of Form).ToArray()
@@ -189,12 +189,17 @@ Public Class DrillDownTests
             Dim f As Form = MoBaoCao("S10F_BC_TonKho", Chon(dDau, dCuoi, "cboMaKho", "KDA"))
             Dim g As C1.Win.C1FlexGrid.C1FlexGrid = Luoi(f)
             Assert.Equal({"HHDA|4|400000", "HHDB|5|100000", "TỔNG CỘNG:|9|500000"}, Dong(g, "MaHang", "SLTon", "TienTon"))
-            For Each k As String() In {({"1", "6"}), ({"2", "3"})}
-                Assert.True(g.StartEditing(CInt(k(0)), g.Cols("SLKiemKho").Index, k(1)(0)))
-                Dim tb As TextBox = g.Controls.OfType(Of TextBox)().First()
-                tb.GetType().GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tb, {New KeyEventArgs(Keys.Enter)})
-            Next
-            Assert.Equal({"HHDA|6|2", "HHDB|3|-2"}, Dong(g, "MaHang", "SLKiemKho", "SLChenhLech").Take(2).ToArray())
+            ' A count typed on the TỔNG CỘNG row gives it no difference, so it never becomes a line.
+            Dim ghi As Action(Of Integer, String) = Sub(r, s)
+                                                         Assert.True(g.StartEditing(r, g.Cols("SLKiemKho").Index))
+                                                         Dim tb As TextBox = g.Controls.OfType(Of TextBox)().First()
+                                                         tb.Text = s
+                                                         tb.GetType().GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tb, {New KeyEventArgs(Keys.Enter)})
+                                                     End Sub
+            ghi(1, "6")
+            ghi(2, "3")
+            ghi(3, "5")
+            Assert.Equal({"HHDA|6|2", "HHDB|3|-2", "TỔNG CỘNG:|5|"}, Dong(g, "MaHang", "SLKiemKho", "SLChenhLech"))
             For Each k As Object() In {({"lnkPhieuNhapKho", GetType(S01_Kho.S01F_PhieuNhapKho), "HHDA|KDA|2|100000|200000"}),
                                        ({"lnkPhieuXuatKho", GetType(S01_Kho.S01F_PhieuXuatKho), "HHDB|KDA|2|20000|40000"})}
                 Dim lnk As LinkLabel = CType(DieuKhien(f, CStr(k(0))), LinkLabel)
@@ -205,6 +210,9 @@ Public Class DrillDownTests
                 Assert.IsType(CType(k(1), Type), w)
                 Assert.Equal({CStr(k(2))}, Dong(CType(w, ChungTu.frmChungTu).dtLines, "MaHang", "MaKho", "SoLuong", "GiaVon", "ThanhTien"))
             Next
+            ' A count cleared again clears its difference.
+            ghi(1, "")
+            Assert.Equal("HHDA||", Dong(g, "MaHang", "SLKiemKho", "SLChenhLech")(0))
         Finally
             DongMoi(truoc)
         End Try
