@@ -70,7 +70,8 @@ Public Class S10F_BELTEVIK_BCChiTietHangBanTheoNhomHang
             sec.aaSetPermission(Me)
         Catch ex As Exception
             ' Any failure in loading data or applying language or permissions closes the form.
-            ' This still raises aaEventFinding with the default find.
+            ' This still raises aaEventFinding, with find marking the dialog as cancelled.
+            If find = 0 Then find = 1
             Me.Close()
         End Try
 
