@@ -85,6 +85,8 @@ Public Class S10F_BELTEVIK_BCDoanhSoNhaHang
             sec.aaSetPermission(Me)
 
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
+            If find = 0 Then find = 1
             Me.Close()
         End Try
     End Sub
