@@ -68,7 +68,10 @@ Public Class S10F_BELTEVIK_BCDoanhThuNgay
             sec.aaSet_Control(Me, lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception
-            ' Closing here still raises aaEventFinding with whatever dates and find are current.
+            ' Closing here still raises aaEventFinding, with find set to a nonzero (cancel) value.
+            If find = 0 Then
+                find = 1
+            End If
             Me.Close()
         End Try
     End Sub
