@@ -81,7 +81,10 @@ Public Class S10F_BELTEVIK_BKChungTuTheoMaPhi
             Call LoadData()
             Call sec.aaSet_Control(Me, lg)
             Call sec.aaSetPermission(Me)
-        Catch ex As Exception : Me.Close() : End Try
+        Catch ex As Exception
+            If find = 0 Then find = 1
+            Me.Close()
+        End Try
     End Sub
     ''' <summary>
     ''' Xử lý khi bấm Button ESC => Đóng Form
