@@ -70,7 +70,9 @@ Public Class S10F_BELTEVIK_ChiPhiNhomTheoPB
 
         Catch ex As Exception
             ' Any error in loading or applying permissions closes the form, which still raises the
-            ' finding event.
+            ' finding event, reported the same way as a cancel.
+            MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            If find = 0 Then find = 1
             Me.Close()
         End Try
     End Sub
