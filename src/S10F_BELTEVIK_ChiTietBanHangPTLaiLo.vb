@@ -54,8 +54,8 @@ Public Class S10F_BELTEVIK_ChiTietBanHangPTLaiLo
             sec.aaSet_Control(Me, lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception ' Ngưng ctr nếu có xẩy ra lõi
-            ' Closing here still raises aaEventFinding, with find as set by the constructor.
-            Me.Close()
+            ' Closing here goes through Bỏ qua, so aaEventFinding reports a cancel.
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
     Private Sub MyFrom_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
