@@ -96,7 +96,11 @@ Public Class S10F_BELTEVIK_ChiTietHangBanCoGiaVon
             sec.aaSet_Control(Me, lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception
-            ' Closing here still raises aaEventFinding, with find as the constructor set it.
+            ' Closing here still raises aaEventFinding, passed back as a cancel.
+            MessageBox.Show(ex.Message)
+            If find = 0 Then
+                find = 1
+            End If
             Me.Close()
         End Try
     End Sub
