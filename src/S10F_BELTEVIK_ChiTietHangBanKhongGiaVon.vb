@@ -86,6 +86,9 @@ Public Class S10F_BELTEVIK_ChiTietHangBanKhongGiaVon
         Catch ex As Exception
             ' Closing here still raises aaEventFinding, possibly before the controls hold loaded
             ' values.
+            If find = 0 Then
+                find = 1
+            End If
             Me.Close()
         End Try
     End Sub
