@@ -47,12 +47,13 @@ Public Class S10F_BELTEVIK_CongNoPhaiThuChoKH
 #Region "Load Form"
     Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' A failure here closes the form, which still raises aaEventFinding from FormClosing with
-        ' find as it stands.
+        ' find marked as dismissed.
         Try
             LoadData()
             sec.aaSet_Control(Me, lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception
+            If find = 0 Then find = 1
             Me.Close()
         End Try
     End Sub
