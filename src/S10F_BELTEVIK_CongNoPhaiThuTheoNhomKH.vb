@@ -67,8 +67,9 @@ Public Class S10F_BELTEVIK_CongNoPhaiThuTheoNhomKH
             sec.aaSet_Control(Me, lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception
-            ' Closing here still raises aaEventFinding with the current find, which is 0 unless
-            ' the constructor passed another value.
+            ' Closing here still raises aaEventFinding, with find set to the cancel result as
+            ' Bỏ qua would set it.
+            If find = 0 Then find = 1
             Me.Close()
         End Try
     End Sub
