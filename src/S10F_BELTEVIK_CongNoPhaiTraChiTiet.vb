@@ -56,6 +56,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiTraChiTiet
         Catch ex As Exception
             ' Any failure while loading the lists or applying permissions closes the dialog
             ' without a message.
+            If find = 0 Then find = 1
             Me.Close()
         End Try
     End Sub
