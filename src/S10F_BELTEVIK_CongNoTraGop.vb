@@ -38,7 +38,9 @@ Public Class S10F_BELTEVIK_CongNoTraGop
             sec.aaSet_Control(Me, lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception
-            ' This close still raises aaEventFinding, carrying the constructor's find value.
+            ' This close still raises aaEventFinding, reported the same way as a cancel.
+            MessageBox.Show(ex.Message)
+            If find = 0 Then find = 1
             Me.Close()
         End Try
     End Sub
