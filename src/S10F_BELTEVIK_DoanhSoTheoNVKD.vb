@@ -62,6 +62,9 @@ Public Class S10F_BELTEVIK_DoanhSoTheoNVKD
             sec.aaSet_Control(Me, lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception
+            If find = 0 Then
+                find = 1
+            End If
             Me.Close()
         End Try
     End Sub
