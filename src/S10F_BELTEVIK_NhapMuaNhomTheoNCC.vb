@@ -87,6 +87,9 @@ Public Class S10F_BELTEVIK_NhapMuaNhomTheoNCC
         Catch ex As Exception
             ' Any failure while loading or applying permissions closes the dialog before it is
             ' shown.
+            If find = 0 Then
+                find = 1
+            End If
             Me.Close()
             Exit Sub
         End Try
