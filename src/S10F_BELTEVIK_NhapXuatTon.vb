@@ -91,8 +91,11 @@ Public Class S10F_BELTEVIK_NhapXuatTon
             sec.aaSet_Control(Me, lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception
-            ' This close still raises aaEventFinding through FormClosing, with find at its
-            ' constructed value (0 unless given).
+            ' This close still raises aaEventFinding through FormClosing, with find set as for
+            ' Cancel.
+            If find = 0 Then
+                find = 1
+            End If
             Me.Close()
         End Try
     End Sub
