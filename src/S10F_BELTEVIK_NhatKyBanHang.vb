@@ -63,7 +63,11 @@ Public Class S10F_BELTEVIK_NhatKyBanHang
             sec.aaSet_Control(Me, lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception
-            ' The close still raises aaEventFinding with the current find value.
+            MessageBox.Show(ex.Message)
+            ' The close still raises aaEventFinding; find is made nonzero, as after Bỏ qua.
+            If find = 0 Then
+                find = 1
+            End If
             Me.Close()
         End Try
     End Sub
