@@ -42,6 +42,9 @@ Public Class S10F_BELTEVIK_NhatKyMuaHang
             sec.aaSet_Control(Me, lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception
+            If find = 0 Then
+                find = 1
+            End If
             Me.Close()
         End Try
     End Sub
