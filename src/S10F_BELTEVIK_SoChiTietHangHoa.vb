@@ -83,6 +83,10 @@ Public Class S10F_BELTEVIK_SoChiTietHangHoa
             sec.aaSet_Control(Me, lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
+            If find = 0 Then
+                find = 1
+            End If
             Me.Close()
         End Try
 
