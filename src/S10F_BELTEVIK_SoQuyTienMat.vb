@@ -67,6 +67,8 @@ Public Class S10F_BELTEVIK_SoQuyTienMat
             sec.aaSet_Control(Me, lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
+            If find = 0 Then find = 1
             Me.Close()
         End Try
 
