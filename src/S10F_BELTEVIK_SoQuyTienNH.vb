@@ -63,6 +63,8 @@ Public Class S10F_BELTEVIK_SoQuyTienNH
         Try
             LoadData()
         Catch ex As Exception
+            MsgBox(ex.Message, , "Thong Bao")
+            If find = 0 Then find = 1
             Me.Close()
             Exit Sub
         End Try
