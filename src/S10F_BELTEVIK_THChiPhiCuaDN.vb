@@ -71,8 +71,10 @@ Public Class S10F_BELTEVIK_THChiPhiCuaDN
             sec.aaSet_Control(Me, lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception
-            ' Closing here still raises aaEventFinding through FormClosing, carrying the current
-            ' find value.
+            ' Closing here still raises aaEventFinding through FormClosing, with a nonzero
+            ' find value so the filter counts as dismissed.
+            MessageBox.Show(ex.Message)
+            If find = 0 Then find = 1
             Me.Close()
         End Try
     End Sub
