@@ -45,7 +45,9 @@ Public Class S10F_BELTEVIK_TheKho
             sec.aaSet_Control(Me, lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception
-            ' Any failure while loading closes the form without a message.
+            ' Any failure while loading shows the error and closes the form as a cancel.
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
+            If find = 0 Then find = 1
             Me.Close()
         End Try
 
