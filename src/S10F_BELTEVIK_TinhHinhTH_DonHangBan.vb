@@ -55,7 +55,8 @@ Public Class S10F_BELTEVIK_TinhHinhTH_DonHangBan
             sec.aaSet_Control(Me, lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception
-            ' This close still raises aaEventFinding through FormClosing, with find as it stands.
+            ' This close still raises aaEventFinding through FormClosing, marked as not confirmed.
+            If find = 0 Then find = 1
             Me.Close()
         End Try
     End Sub
