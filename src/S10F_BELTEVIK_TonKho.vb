@@ -66,7 +66,8 @@ Public Class S10F_BELTEVIK_TonKho
             Call sec.aaSet_Control(Me, lg)
             Call sec.aaSetPermission(Me)
         Catch ex As Exception
-            ' Any failure while loading or applying permissions closes the dialog.
+            ' Any failure while loading or applying permissions closes the dialog as cancelled.
+            If Me.find = 0 Then Me.find = 1
             Me.Close()
 
         End Try
