@@ -103,6 +103,8 @@ Public Class S10F_BELTEVIK_TongHopHangNhapMua
             sec.aaSet_Control(Me, lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
+            If find = 0 Then find = 1
             Me.Close()
         End Try
     End Sub
