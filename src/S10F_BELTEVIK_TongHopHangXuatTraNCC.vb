@@ -59,7 +59,8 @@ Public Class S10F_BELTEVIK_TongHopHangXuatTraNCC
             sec.aaSet_Control(Me, lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception
-            Me.Close()
+            MessageBox.Show(ex.Message)
+            btnBoQua_Click(Nothing, Nothing)
         End Try
 
     End Sub
