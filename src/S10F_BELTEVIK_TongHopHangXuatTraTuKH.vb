@@ -50,8 +50,9 @@ Public Class S10F_BELTEVIK_TongHopHangXuatTraTuKH
             sec.aaSet_Control(Me, lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception
-            ' Closing here still raises aaEventFinding, carrying find's current value, which is 0
-            ' unless the constructor set it.
+            ' Closing here still raises aaEventFinding; a find of 0 becomes 1, as with Bỏ qua,
+            ' so a failed load is not taken as Nhận.
+            If find = 0 Then find = 1
             Me.Close()
         End Try
     End Sub
