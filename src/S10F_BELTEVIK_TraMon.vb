@@ -74,6 +74,8 @@ Public Class S10F_BELTEVIK_TraMon
         Catch ex As Exception
             ' A failure in loading or security setup closes the form, which still raises
             ' aaEventFinding.
+            MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            If find = 0 Then find = 1
             Me.Close()
         End Try
     End Sub
