@@ -26,6 +26,7 @@ Public Class S10F_ExportChiTietBanHang
             End If
             If fClose Then Me.Close()
         Catch ex As Exception
+            MessageBox.Show("Lỗi: " & vbCrLf & ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Me.Close()
         End Try
 
@@ -134,7 +135,12 @@ Public Class S10F_ExportChiTietBanHang
     ''' LẤY DỮ LIỆU ĐẶT VÀO GRID
     ''' </summary>
     Private Sub btnF6_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnF6.Click
-        dtDuLieu = GetList()
+        Try
+            dtDuLieu = GetList()
+        Catch ex As Exception
+            ' GetList already showed the error message
+            Exit Sub
+        End Try
         ' FormatGrid must come after the new DataSource, since the columns it formats come from
         ' that table.
         g.Redraw = False
