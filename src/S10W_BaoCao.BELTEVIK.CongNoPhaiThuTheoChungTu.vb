@@ -26,9 +26,9 @@ Public Class S10F_BELTEVIK_CongNoPhaiThuTheoChungTu
     Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = Cursors.WaitCursor
         ' Raised on every close, including a failed load, so the listener always receives the
-        ' criteria. bFind is 0 after Nhận and nonzero after Bỏ qua. The settled-invoice text must
-        ' convert with CInt.
-        RaiseEvent aaEventFinding(dtpTuNgay.aaValue, dtpDenNgay.aaValue, CStr(cboMaKH.aaValueCode), txtSoPhieu.aaText, txtSoHoaDon.aaText, CInt(txtHienThiHD.aaText), find)
+        ' criteria. bFind is 0 after Nhận and nonzero after Bỏ qua. The settled-invoice text is
+        ' read with Val, so a blank or non-numeric entry gives 0.
+        RaiseEvent aaEventFinding(dtpTuNgay.aaValue, dtpDenNgay.aaValue, CStr(cboMaKH.aaValueCode), txtSoPhieu.aaText, txtSoHoaDon.aaText, CInt(Val(txtHienThiHD.aaText)), find)
         Me.Cursor = Cursors.Default
     End Sub
 #End Region
@@ -84,7 +84,10 @@ Public Class S10F_BELTEVIK_CongNoPhaiThuTheoChungTu
             sec.aaSet_Control(Me, lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception
-            ' Closing here still raises aaEventFinding through FormClosing, with find unchanged.
+            ' Closing here still raises aaEventFinding through FormClosing, marked as cancelled.
+            If find = 0 Then
+                find = 1
+            End If
             Me.Close()
         End Try
     End Sub

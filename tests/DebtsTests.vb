@@ -76,7 +76,7 @@ Public Class DebtsTests
     End Sub
 
     ''' <summary>"Hiển thị HD đã TT" takes digits only: x, 1, 2 and Backspace typed into it leave "1", and Nhận
-    ''' shows the paid invoice with no message.</summary>
+    ''' shows the paid invoice with no message; left blank, Nhận leaves it out.</summary>
     <Fact>
     Public Sub PhaiThuTheoChungTu_OChiNhanSo()
         Dim strO As String = Nothing, n As Integer = ThongBao.Count
@@ -95,6 +95,11 @@ Public Class DebtsTests
             Assert.Equal("1", strO)
             Assert.Equal(n, ThongBao.Count)
             Assert.Contains("HD7-03", Dong(f, "SoCT"))
+            f.Close()
+            ' Left blank, the field reads as 0: Nhận still delivers the criteria, without the paid invoice.
+            f = MoBaoCao("S10F_BC_CongNoPhaiThuTheoChungTu", Chon(dDau, dCuoi, "txtHienThiHD", ""))
+            Assert.DoesNotContain("HD7-03", Dong(f, "SoCT"))
+            Assert.Equal(n, ThongBao.Count)
         Finally
             f.Close()
         End Try
