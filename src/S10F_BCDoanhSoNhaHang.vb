@@ -173,7 +173,7 @@ Public Class S10F_BCDoanhSoNhaHang
             Catch ex As Exception
                 ' A failed load closes the form, since GetList has already shown its message and
                 ' rethrown.
-                Me.Close()
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
             End Try
         End If
     End Sub

@@ -168,7 +168,7 @@ Public Class S10F_BC_BKChungTuTheoMaPhi
             Catch ex As Exception
                 ' GetList has already shown the error message before rethrowing, so the form just
                 ' closes here.
-                Me.Close()
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
                 Exit Sub
             End Try
         End If

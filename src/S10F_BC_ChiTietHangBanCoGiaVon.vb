@@ -152,7 +152,7 @@ Partial Class S10F_BC_ChiTietHangBanCoGiaVon
             Catch ex As Exception
                 ' Any failure while loading closes the report; GetList has already shown its
                 ' message before rethrowing.
-                Me.Close()
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
             End Try
 
         End If

@@ -171,7 +171,7 @@ Public Class S10F_BC_ChiTietHangBanKhongGiaVon
             Catch ex As Exception
                 MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
                 ' If the data cannot be loaded, the form closes rather than show an empty report.
-                Me.Close()
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
             End Try
         End If
     End Sub

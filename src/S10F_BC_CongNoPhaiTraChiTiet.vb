@@ -215,7 +215,7 @@ Public Class S10F_BC_CongNoPhaiTraChiTiet
                 DoDLVaoLuoi()
 
             Catch ex As Exception
-                Me.Close()
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
             End Try
         End If
     End Sub

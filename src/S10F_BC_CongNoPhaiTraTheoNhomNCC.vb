@@ -143,7 +143,7 @@ Public Class S10F_BC_CongNoPhaiTraTheoNhomNCC
 
                 DoDLVaoLuoi()
             Catch ex As Exception
-                Me.Close()
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
             End Try
         End If
     End Sub

@@ -161,7 +161,7 @@ Public Class S10F_BC_KetQuaKinhDoanh
                 DoDLVaoLuoi()
 
             Catch ex As Exception
-                Me.Close()
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
             End Try
         End If
     End Sub

@@ -146,7 +146,7 @@ Public Class S10F_BC_SoQuyTienMat
             Catch ex As Exception
                 ' GetList and DoDLVaoLuoi have already shown their own messages, so a failed load
                 ' just closes the form.
-                Me.Close()
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
             End Try
         End If
     End Sub

@@ -157,7 +157,7 @@ Public Class S10F_BC_THChiPhiCuaDN
             Catch ex As Exception
                 ' GetList rethrows after showing its message, so a failed query closes the report
                 ' window.
-                Me.Close()
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
             End Try
         End If
     End Sub

@@ -167,7 +167,7 @@ Public Class S10F_BC_TheKho
             Catch ex As Exception
                 ' GetList has already shown its message before rethrowing, so a failed load just
                 ' closes the report.
-                Me.Close()
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
             End Try
         End If
     End Sub

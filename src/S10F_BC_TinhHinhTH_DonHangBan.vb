@@ -162,7 +162,7 @@ Partial Public Class S10F_BC_TinhHinhTH_DonHangBan
                 DoDLVaoLuoi()
             Catch ex As Exception
                 ' A query failure (GetList shows the message and rethrows) closes the report.
-                Me.Close()
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
             End Try
         End If
     End Sub

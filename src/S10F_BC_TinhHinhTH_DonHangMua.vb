@@ -149,7 +149,7 @@ Public Class S10F_BC_TinhHinhTH_DonHangMua
                 dtFind = dtDuLieu.Copy()
                 DoDLVaoLuoi()
             Catch ex As Exception
-                Me.Close()
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
             End Try
 
         End If

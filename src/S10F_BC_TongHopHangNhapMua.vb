@@ -172,7 +172,7 @@ Public Class S10F_BC_TongHopHangNhapMua
             Catch
                 ' GetList has already shown the error, so the form is closed here without another
                 ' message.
-                Me.Close()
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
             End Try
         End If
     End Sub

@@ -198,7 +198,7 @@ Public Class S10F_BC_TongHopHangXuatTraNCC
                 DoDLVaoLuoi()
             Catch ex As Exception
                 ' A failed query was already reported by GetList, so the form just closes.
-                Me.Close()
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
             End Try
         End If
     End Sub

@@ -204,7 +204,7 @@ Public Class S10F_BC_TongHopHangXuatTraTuKH
 
                 DoDLVaoLuoi()
             Catch ex As Exception
-                Me.Close()
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
             End Try
         End If
     End Sub

@@ -156,7 +156,7 @@ Public Class S10F_BC_TraMon
                 DoDLVaoLuoi()
 
             Catch ex As Exception
-                Me.Close()
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
             End Try
 
         End If
