@@ -309,6 +309,7 @@ Public Class S10F_BC_CongNoPhaiTraTheoNhomNCC
             If g Is Nothing Then Exit Sub
             ' Group subtotal rows have no supplier code, so double-clicking them does nothing.
             If g.Rows(g.Row).IsNode Then Exit Sub
+            If dtFind IsNot Nothing AndAlso dtFind.Rows.Count > 0 AndAlso g.Row = g.Rows.Count - 1 Then Exit Sub
             Dim f As New S10F_BC_CongNoPhaiTraChiTiet(o, Me.sec, lg, strUser, CStr(g.Item(g.Row, "MaKH")), dTuNgay, dDenNgay)
             CheckFormIsLoad(f)
         Catch ex As Exception

@@ -335,6 +335,7 @@ Public Class S10F_BC_NhapXuatTon
     Private Sub g_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles g.DoubleClick
         Try
             If g Is Nothing Then Exit Sub
+            If dtFind IsNot Nothing AndAlso dtFind.Rows.Count > 0 AndAlso g.Row = g.Rows.Count - 1 Then Exit Sub
             Dim frm As New S10F_BC_TheKho(o, sec, lg, strUser, CStr(g(g.Row, "MaHang")), dTuNgay, dDenNgay)
             CheckFormIsLoad(frm)
         Catch ex As Exception

@@ -105,17 +105,19 @@ Public Class DrillDownTests
         End Try
     End Sub
 
-    ''' <summary>The TỔNG CỘNG row (a DataRow with no LoaiCT) of the sales journal and of both ledgers opens
-    ''' nothing and shows no message.</summary>
+    ''' <summary>The TỔNG CỘNG row of the sales journal, of both ledgers and of the reports whose row opens a
+    ''' ledger or stock card opens nothing and shows no message.</summary>
     <Fact>
     Public Sub DongTongCong_KhongMoGiKhongBaoLoi()
         Dim truoc As Form() = Application.OpenForms.Cast(Of Form).ToArray()
         Try
-            For Each k As String() In {({"S10F_BC_NhatKyBanHang", "KHDA", "SoPhieuNhap"}), ({"S10F_BC_CongNoPhaiThuChiTiet", "KHDA", "SoCT"}),
-                                       ({"S10F_BC_CongNoPhaiTraChiTiet", "NCCDA", "SoCT"})}
-                Dim f As Form = MoBaoCao(k(0), Chon(dDau, dCuoi, "cboMaKH", k(1)))
+            For Each k As String() In {({"S10F_BC_NhatKyBanHang", "cboMaKH", "KHDA", "SoPhieuNhap"}), ({"S10F_BC_CongNoPhaiThuChiTiet", "cboMaKH", "KHDA", "SoCT"}),
+                                       ({"S10F_BC_CongNoPhaiTraChiTiet", "cboMaKH", "NCCDA", "SoCT"}), ({"S10F_BC_CongNoPhaiThuChoKH", "cboMaKH", "KHDA", "MaKH"}),
+                                       ({"S10F_BC_CongNoPhaiThuTheoNhomKH", "cboMaKH", "KHDA", "MaKH"}), ({"S10F_BC_CongNoPhaiTraChoNCC", "cboMaKH", "NCCDA", "MaKH"}),
+                                       ({"S10F_BC_CongNoPhaiTraTheoNhomNCC", "cboMaKH", "NCCDA", "MaKH"}), ({"S10F_BC_NhapXuatTon", "cboMaKho", "KDA", "MaHang"})}
+                Dim f As Form = MoBaoCao(k(0), Chon(dDau, dCuoi, k(1), k(2)))
                 Dim n As Integer = ThongBao.Count
-                Assert.Null(NhapDup(f, k(2), "TỔNG CỘNG:"))
+                Assert.Null(NhapDup(f, k(3), "TỔNG CỘNG:"))
                 Assert.Equal(n, ThongBao.Count)
             Next
         Finally
