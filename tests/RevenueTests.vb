@@ -14,6 +14,8 @@ Public Class RevenueTests
         Dim cot As String() = {"STTu", "NoiDung", "SoHoaDon", "TienHang", "TienThue", "TienCK", "PhiPhucVu", "TongTien"}
         Assert.Equal({"1|03/03/2025|2|320000|29500|15000|5000|339500", "2|10/03/2025|1|50000|4700|3000|0|51700",
                       "|TỔNG CỘNG:|3|370000|34200|18000|5000|391200"}, Dong(f, cot))
+        ' F6 pressed while its dialog is still open brings that dialog forward: its Nhận reloads the report.
+        NutBam(f, "btnF6").PerformClick()
         TimLai(f, Chon(New Date(2025, 3, 4), dCuoi))
         Assert.Equal({"1|10/03/2025|1|50000|4700|3000|0|51700", "|TỔNG CỘNG:|1|50000|4700|3000|0|51700"}, Dong(f, cot))
         f.Close()
