@@ -128,7 +128,7 @@ Public Class S10F_BCDoanhThuNhomTheoThang
             Me.Cursor = Cursors.Default
         Catch ex As Exception
             Me.Cursor = Cursors.Default
-            tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
+            If tmp IsNot Nothing Then tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
             MessageBox.Show("Lỗi: " & vbCrLf & ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub

@@ -136,7 +136,7 @@ Public Class S10F_BCTongHopNhaHang
             Me.Cursor = Cursors.Arrow
         Catch ex As Exception
             Me.Cursor = Cursors.Arrow
-            tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
+            If tmp IsNot Nothing Then tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
             MessageBox.Show("Lỗi: " + vbNewLine + ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub

@@ -138,7 +138,7 @@ Public Class S10F_BC_BKChungTuTheoMaPhi
             Cursor = Cursors.Default
         Catch ex As Exception
             Cursor = Cursors.Default
-            tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
+            If tmp IsNot Nothing Then tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
             System.Windows.Forms.MessageBox.Show("Lỗi: " & vbNewLine & ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 

@@ -170,7 +170,7 @@ Public Class S10F_BC_ChiPhiNhomTheoPB
         Catch ex As Exception
             Me.Cursor = Cursors.Default
             ' Excel is released on failure too, so no hidden Excel instance is left running.
-            tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
+            If tmp IsNot Nothing Then tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
             MessageBox.Show("Lỗi: " & vbCrLf & ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
         End Try

@@ -123,7 +123,7 @@ Partial Class S10F_BC_ChiTietHangBanCoGiaVon
         Catch ex As Exception
             Me.Cursor = Cursors.Default
             ' Excel is released here as well, so a failed export does not leave the workbook open.
-            tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
+            If tmp IsNot Nothing Then tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
             MessageBox.Show("Lỗi: " & vbCrLf & ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub

@@ -95,7 +95,7 @@ Public Class S10F_BC_CongNoPhaiTraTheoChungTu
         Catch ex As Exception
             Me.Cursor = Cursors.Default
             ' Releases the Excel objects when the export fails partway.
-            tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
+            If tmp IsNot Nothing Then tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
             MessageBox.Show("Lỗi: " & vbCrLf & ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub

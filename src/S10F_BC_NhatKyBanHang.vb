@@ -141,7 +141,7 @@ Public Class S10F_BC_NhatKyBanHang
             Me.Cursor = System.Windows.Forms.Cursors.Default
         Catch ex As Exception
             Me.Cursor = System.Windows.Forms.Cursors.Default
-            tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
+            If tmp IsNot Nothing Then tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
             MessageBox.Show("Lỗi: " & vbCrLf & ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 

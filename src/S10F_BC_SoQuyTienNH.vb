@@ -132,7 +132,7 @@ Public Class S10F_BC_SoQuyTienNH
         Catch ex As Exception
             Me.Cursor = Cursors.Default
             ' Releases the Excel objects on any failure so no hidden instance stays open.
-            tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
+            If tmp IsNot Nothing Then tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
             MessageBox.Show("Lỗi: " & Chr(13) & ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub

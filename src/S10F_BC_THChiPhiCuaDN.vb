@@ -127,7 +127,7 @@ Public Class S10F_BC_THChiPhiCuaDN
         Catch ex As Exception
             Cursor = Cursors.Default
             ' Releases Excel after a failure part way through filling the sheet.
-            tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
+            If tmp IsNot Nothing Then tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
             MessageBox.Show("Lỗi: " & vbNewLine & ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub

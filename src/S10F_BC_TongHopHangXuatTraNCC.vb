@@ -163,7 +163,7 @@ Public Class S10F_BC_TongHopHangXuatTraNCC
             Cursor = Cursors.Default
             ' Excel is also released on error, so no Excel instance stays open after a failed
             ' export.
-            tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
+            If tmp IsNot Nothing Then tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
             MessageBox.Show("Lỗi: " & vbCrLf & ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub

@@ -125,7 +125,7 @@ Public Class S10F_BC_TraMon
         Catch ex As Exception
             Me.Cursor = Cursors.Default
             ' Releases the Excel objects on any failure so no Excel instance is left running.
-            tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
+            If tmp IsNot Nothing Then tmp.CreateTemplate_Destroy(oExcel, wBook, wSheets)
             MessageBox.Show("Lỗi: " + vbCrLf + ex.Message, "Thong Bao", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
