@@ -210,7 +210,7 @@ Public Class S10F_BCChiTietHangBanTheoNhomHang
                 Return dt
             End With
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' The error is rethrown after the message so that the caller's handler closes the
             ' form.
             Throw ex

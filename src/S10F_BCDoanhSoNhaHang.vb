@@ -200,7 +200,7 @@ Public Class S10F_BCDoanhSoNhaHang
             Dim dt As DataTable = o.ExecCommand_ReturnTable(o.Get_NewCommand())
             Return dt
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." + vbCrLf + ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." + vbCrLf + ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' The rethrow lets the caller close the form instead of showing an empty grid.
             Throw ex
         End Try

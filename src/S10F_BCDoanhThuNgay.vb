@@ -151,7 +151,7 @@ Public Class S10F_BCDoanhThuNgay
             Dim dt As DataTable = o.ExecCommand_ReturnTable(o.Get_NewCommand)
             Return dt
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' The message is shown first, then the exception is rethrown so the aaEventFinding
             ' handler closes the form.
             Throw ex

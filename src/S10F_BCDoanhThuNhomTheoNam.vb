@@ -150,7 +150,7 @@ Public Class S10F_BCDoanhThuNhomTheoNam
             Dim dt As DataTable = o.ExecCommand_ReturnTable(o.Get_NewCommand)
             Return dt
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbNewLine & ex.Message, MsgBoxStyle.OkCancel, "RalneTix")
+            MsgBox("Không lấy được dữ liệu." & vbNewLine & ex.Message, MsgBoxStyle.OkOnly, "RalneTix")
             ' The error is rethrown after the message, so btnF6 stops before loading the grid.
             Throw ex
         End Try

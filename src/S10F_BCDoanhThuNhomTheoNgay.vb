@@ -163,7 +163,7 @@ Public Class S10F_BCDoanhThuNhomTheoNgay
             Dim dt As DataTable = o.ExecCommand_ReturnTable(o.Get_NewCommand)
             Return dt
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' Rethrowing makes the search handler show its own message and leave the grid as it
             ' was.
             Throw ex

@@ -158,7 +158,7 @@ Public Class S10F_BCDoanhThuNhomTheoThang
             Dim dtResult As DataTable = o.ExecCommand_ReturnTable(o.Get_NewCommand())
             Return dtResult
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "RalneTix")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "RalneTix")
             ' The message is shown here and the error is rethrown, so btnF6_Click shows a second
             ' message and the grid keeps its previous data.
             Throw ex

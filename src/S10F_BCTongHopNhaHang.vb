@@ -192,7 +192,7 @@ Public Class S10F_BCTongHopNhaHang
             Dim dt As DataTable = o.ExecCommand_ReturnTable(o.Get_NewCommand)
             Return dt
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." + vbNewLine + ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." + vbNewLine + ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' Rethrown so that aaEventFinding closes the form instead of binding an empty grid.
             Throw ex
         End Try

@@ -206,7 +206,7 @@ Public Class S10F_BC_BanHangNhomTheoKH
             Return dtB
 
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' Rethrown so the caller can close the form; the message box alone does not stop the
             ' load.
             Throw ex

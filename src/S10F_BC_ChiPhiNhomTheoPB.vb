@@ -236,7 +236,7 @@ Public Class S10F_BC_ChiPhiNhomTheoPB
 
             GetList = dt
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' The error is rethrown after the message, so the caller closes the form.
             Throw ex
         End Try

@@ -180,7 +180,7 @@ Public Class S10F_BC_ChiTietBanHangPTLaiLo
             Dim dt As DataTable = o.ExecCommand_ReturnTable(o.Get_NewCommand())
             Return dt
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' The error is shown and then rethrown. The event handler catches it and closes the
             ' form.
             Throw ex

@@ -187,7 +187,7 @@ Partial Class S10F_BC_ChiTietHangBanCoGiaVon
 
             Return dt
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Throw ex
         End Try
     End Function

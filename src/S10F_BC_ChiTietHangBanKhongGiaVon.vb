@@ -198,7 +198,7 @@ Public Class S10F_BC_ChiTietHangBanKhongGiaVon
             Dim dt As DataTable = o.ExecCommand_ReturnTable(o.Get_NewCommand)
             Return dt
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' The error is rethrown so that the search handler can close the form.
             Throw ex
         End Try

@@ -259,7 +259,7 @@ Public Class S10F_BC_CongNoPhaiThuChiTiet
 
             Return dt
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." + vbNewLine + ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." + vbNewLine + ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Throw ex
         End Try
 

@@ -178,7 +178,7 @@ Public Class S10F_BC_CongNoPhaiThuChoKH
             dt = o.ExecCommand_ReturnTable(o.Get_NewCommand)
             Return dt
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' The error is rethrown so that the search event closes the form instead of showing an
             ' empty grid.
             Throw ex

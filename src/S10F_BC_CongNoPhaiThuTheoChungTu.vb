@@ -206,7 +206,7 @@ Public Class S10F_BC_CongNoPhaiThuTheoChungTu
             dtF = o.ExecCommand_ReturnTable(o.Get_NewCommand)
             Return dtF
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' Rethrown after the message so callers stop. In the search handler this closes the
             ' form.
             Throw ex

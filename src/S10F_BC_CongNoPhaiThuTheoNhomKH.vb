@@ -173,7 +173,7 @@ Public Class S10F_BC_CongNoPhaiThuTheoNhomKH
             o.Add_MyParametersCommand("@lang", SqlDbType.NVarChar, lg)
             Return o.ExecCommand_ReturnTable(o.Get_NewCommand)
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' This is rethrown after the message so the event handler's catch closes the form.
             Throw ex
         End Try

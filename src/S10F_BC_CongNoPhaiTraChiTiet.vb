@@ -242,7 +242,7 @@ Public Class S10F_BC_CongNoPhaiTraChiTiet
             Return o.ExecCommand_ReturnTable(o.Get_NewCommand)
 
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Throw ex
         End Try
 

@@ -166,7 +166,7 @@ Public Class S10F_BC_CongNoPhaiTraChoNCC
             dt = o.ExecCommand_ReturnTable(o.Get_NewCommand)
             Return dt
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' The exception is rethrown so that the search handler closes the form.
             Throw ex
         End Try

@@ -156,7 +156,7 @@ Public Class S10F_BC_CongNoPhaiTraTheoChungTu
             Dim dtData As DataTable = o.ExecCommand_ReturnTable(o.Get_NewCommand)
             Return dtData
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' Rethrows after the message so callers stop instead of using a missing table.
             Throw ex
         End Try

@@ -167,7 +167,7 @@ Public Class S10F_BC_CongNoPhaiTraTheoNhomNCC
             Dim dt As DataTable = o.ExecCommand_ReturnTable(o.Get_NewCommand())
             Return dt
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' The error is rethrown so the caller's handler closes the form after the message.
             Throw ex
         End Try

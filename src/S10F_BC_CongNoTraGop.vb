@@ -187,7 +187,7 @@ Public Class S10F_BC_CongNoTraGop
             o.Add_MyParametersCommand("@lang", SqlDbType.NVarChar, lg)
             Return (o.ExecCommand_ReturnTable(o.Get_NewCommand))
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' The error is rethrown so that the event handler closes the form.
             Throw (ex)
         End Try

@@ -185,7 +185,7 @@ Public Class S10F_BC_DoanhSoTheoNVKD
             Dim dt As DataTable = o.ExecCommand_ReturnTable(o.Get_NewCommand())
             Return dt
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' Rethrown so the caller closes the form.
             Throw ex
         End Try

@@ -184,7 +184,7 @@ Public Class S10F_BC_KetQuaKinhDoanh
             Dim dt As DataTable = o.ExecCommand_ReturnTable(o.Get_NewCommand)
             Return dt
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' The exception is rethrown after the message so that aaEventFinding_aaEventFinding
             ' closes the form instead of showing an empty grid.
             Throw ex

@@ -177,7 +177,7 @@ Public Class S10F_BC_NhapMuaNhomTheoNCC
             Dim dtReturn As DataTable = o.ExecCommand_ReturnTable(o.Get_NewCommand())
             Return dtReturn
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' The error is rethrown so the caller's handler closes the form.
             Throw ex
         End Try

@@ -169,9 +169,8 @@ Public Class S10F_BC_NhapXuatTon
             Dim dt As DataTable = o.ExecCommand_ReturnTable(o.Get_NewCommand())
             Return dt
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & ControlChars.NewLine & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & ControlChars.NewLine & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' The exception is rethrown after the message, so the caller's catch closes the form.
-            ' The OkCancel choice is not read.
             Throw (ex)
         End Try
     End Function

@@ -173,7 +173,7 @@ Public Class S10F_BC_NhatKyMuaHang
             Dim Data As DataTable = o.ExecCommand_ReturnTable(o.Get_NewCommand)
             Return Data
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' The error is rethrown after the message so that the handler closes the form.
             Throw ex : Exit Function
         End Try

@@ -180,7 +180,7 @@ Public Class S10F_BC_SoQuyTienNH
             Return dtTemp
         Catch ex As Exception
             ' After the message the error is rethrown, and the event handler closes the form.
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Throw ex
         End Try
     End Function

@@ -191,7 +191,7 @@ Partial Public Class S10F_BC_TinhHinhTH_DonHangBan
             dt = o.ExecCommand_ReturnTable(o.Get_NewCommand)
             Return dt
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." + ControlChars.NewLine + ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." + ControlChars.NewLine + ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Throw ex
         End Try
     End Function

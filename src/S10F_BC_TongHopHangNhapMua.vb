@@ -199,7 +199,7 @@ Public Class S10F_BC_TongHopHangNhapMua
             dtTemp = o.ExecCommand_ReturnTable(o.Get_NewCommand)
             Return dtTemp
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Throw ex
         End Try
     End Function

@@ -232,7 +232,7 @@ Public Class S10F_BC_TongHopHangXuatTraNCC
             Return dt
 
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' The error is thrown again so the event handler can close the form.
             Throw ex
         End Try

@@ -236,7 +236,7 @@ Public Class S10F_BC_TongHopHangXuatTraTuKH
         Catch ex As Exception
             ' The error is shown here and then rethrown, so the finding handler closes the form
             ' instead of binding an empty result.
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Throw ex
         End Try
     End Function

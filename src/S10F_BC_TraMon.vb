@@ -184,7 +184,7 @@ Public Class S10F_BC_TraMon
             Dim dt As DataTable = o.ExecCommand_ReturnTable(o.Get_NewCommand)
             GetList = dt
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' Rethrown so the aaEventFinding handler closes the form instead of showing an empty
             ' report.
             Throw ex

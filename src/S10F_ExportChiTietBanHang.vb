@@ -165,7 +165,7 @@ Public Class S10F_ExportChiTietBanHang
             Return DangTimtable
 
         Catch ex As Exception
-            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkCancel, "Thong Bao")
+            MsgBox("Không lấy được dữ liệu." & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             ' The error is rethrown after the message, so btnF6_Click stops before the grid is
             ' rebound.
             Throw ex
