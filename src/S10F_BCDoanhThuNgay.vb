@@ -230,6 +230,8 @@ Public Class S10F_BCDoanhThuNgay
             g.Redraw = True
             If dtFind.Rows.Count > 0 Then g.StartEditing(1, 1, ChrW(0))
         Catch ex As Exception
+            g.Redraw = True
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
         End Try
     End Sub
 

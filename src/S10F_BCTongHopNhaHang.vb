@@ -290,6 +290,8 @@ Public Class S10F_BCTongHopNhaHang
                 g.StartEditing(1, 1, ChrW(0))
             End If
         Catch ex As Exception
+            g.Redraw = True
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
         End Try
     End Sub
 

@@ -187,6 +187,8 @@ Public Class S10F_BC_CongNoPhaiTraTheoChungTu
                 g.StartEditing(1, 1)
             End If
         Catch ex As Exception
+            g.Redraw = True
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
         End Try
     End Sub
 #End Region

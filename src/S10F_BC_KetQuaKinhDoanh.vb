@@ -225,6 +225,8 @@ Public Class S10F_BC_KetQuaKinhDoanh
             g.Redraw = True
 
         Catch ex As Exception
+            g.Redraw = True
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
         End Try
     End Sub
     Private Sub PrintBC()

@@ -255,7 +255,8 @@ Public Class S10F_BC_NhatKyBanHang
             g.Redraw = True
             If dtFind.Rows.Count > 0 Then g.StartEditing(1, 1)
         Catch ex As Exception
-
+            g.Redraw = True
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
         End Try
     End Sub
     Private Sub PrintBC()

@@ -226,6 +226,8 @@ Public Class S10F_BC_NhatKyMuaHang
             g.Redraw = True
             If dtFind.Rows.Count > 0 Then g.StartEditing(1, 1, ControlChars.NullChar)
         Catch ex As Exception
+            g.Redraw = True
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
         End Try
     End Sub
 #End Region

@@ -348,7 +348,8 @@ Public Class S10F_BC_TongHopHangXuatTraTuKH
                 g.StartEditing(1, 1, Nothing)
             End If
         Catch ex As Exception
-
+            g.Redraw = True
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
         End Try
     End Sub
 #End Region
