@@ -40,6 +40,7 @@ Public Class S10F_BCDoanhSoNhaHang
             ' afterwards, so the form closes as soon as it opens.
             If fClose = True Then Me.Close()
         Catch ex As Exception
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Me.Close()
         End Try
     End Sub

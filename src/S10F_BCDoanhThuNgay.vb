@@ -28,6 +28,7 @@ Public Class S10F_BCDoanhThuNgay
             formatNumReport = dm2.GetThamSoHeThong("FormatNumReport")
         Catch ex As Exception
             ' Any failure during permission or parameter setup closes the report.
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Me.Close()
         End Try
     End Sub

@@ -34,6 +34,7 @@ Public Class S10F_BCDoanhThuNhomTheoNam
             numNam01.Value = Date.Now.Year - 1
             numNam02.Value = Date.Now.Year
         Catch ex As Exception
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Me.Close()
         End Try
 

@@ -37,6 +37,7 @@ Public Class S10F_BCDoanhThuNhomTheoNgay
             dtpTuNgay.aaValue = New Date(Date.Now.Year, Date.Now.Month, 1)
             dtpDenNgay.aaValue = Date.Now
         Catch ex As Exception
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Me.Close()
         End Try
 

@@ -38,7 +38,8 @@ Public Class S10F_BCDoanhThuNhomTheoThang
             numNam02.Value = System.DateTime.Now.Year
 
         Catch ex As Exception
-            ' Any failure during load closes the form without a message.
+            ' Any failure during load closes the form after its message.
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Me.Close()
         End Try
     End Sub

@@ -41,6 +41,7 @@ Public Class S10F_BCTongHopNhaHang
             ' closes as soon as it loads.
             If fClose = True Then Me.Close()
         Catch ex As Exception
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Me.Close()
             Exit Sub
         End Try

@@ -60,6 +60,7 @@ Public Class S10F_BC_ChiPhiNhomTheoPB
 
         Catch ex As Exception
             ' Any failure while applying permissions or reading system parameters closes the form.
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Me.Close()
         End Try
     End Sub

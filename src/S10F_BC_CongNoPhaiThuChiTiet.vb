@@ -113,6 +113,7 @@ Public Class S10F_BC_CongNoPhaiThuChiTiet
 
             End If
         Catch ex As Exception
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Me.Close()
         End Try
     End Sub

@@ -37,6 +37,7 @@ Public Class S10F_BC_CongNoPhaiThuChoKH
             FormatNumExcel = dm2.GetThamSoHeThong("FormatNumExcel")
             formatNumReport = dm2.GetThamSoHeThong("FormatNumReport")
         Catch ex As Exception 'Nếu có lỗi thì không Load form
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Me.Close()
         End Try
     End Sub

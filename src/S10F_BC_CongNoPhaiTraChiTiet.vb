@@ -54,6 +54,7 @@ Public Class S10F_BC_CongNoPhaiTraChiTiet
             End If
 
         Catch ex As Exception
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Me.Close()
         End Try
     End Sub

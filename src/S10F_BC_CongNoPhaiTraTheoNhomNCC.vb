@@ -35,6 +35,7 @@ Public Class S10F_BC_CongNoPhaiTraTheoNhomNCC
             FormatNumExcel = dm2.GetThamSoHeThong("FormatNumExcel")
             formatNumReport = dm2.GetThamSoHeThong("FormatNumReport")
         Catch ex As Exception
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Me.Close()
         End Try
     End Sub

@@ -35,8 +35,9 @@ Public Class S10F_BC_NhatKyMuaHang
             FormatNumExcel = dm2.GetThamSoHeThong("FormatNumExcel")
             formatNumReport = dm2.GetThamSoHeThong("FormatNumReport")
         Catch ex As Exception
-            ' Any failure while loading permissions or system parameters closes the form without a
+            ' Any failure while loading permissions or system parameters closes the form after its
             ' message.
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Me.Close() : Exit Sub
         End Try
     End Sub

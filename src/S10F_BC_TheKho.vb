@@ -40,6 +40,7 @@ Public Class S10F_BC_TheKho
                 Type = 0
             End If
         Catch ex As Exception
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Me.Close()
         End Try
     End Sub

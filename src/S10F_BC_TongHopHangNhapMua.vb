@@ -37,7 +37,8 @@ Public Class S10F_BC_TongHopHangNhapMua
             FormatNumExcel = dm2.GetThamSoHeThong("FormatNumExcel")
             formatNumReport = dm2.GetThamSoHeThong("FormatNumReport")
         Catch ex As Exception
-            ' Any setup failure closes the form without a message.
+            ' Any setup failure closes the form after its message.
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             Me.Close()
         End Try
     End Sub

@@ -71,6 +71,7 @@ Public Class S10F_BELTEVIK_BCChiTietHangBanTheoNhomHang
         Catch ex As Exception
             ' Any failure in loading data or applying language or permissions closes the form.
             ' This still raises aaEventFinding, with find marking the dialog as cancelled.
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             If find = 0 Then find = 1
             Me.Close()
         End Try

@@ -64,6 +64,7 @@ Public Class S10F_BELTEVIK_BCTongHopNhaHang
             sec.aaSetPermission(Me)
         Catch ex As Exception
             ' Closing here still raises aaEventFinding with the current SelectType.
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             If SelectType = 0 Then SelectType = 1
             Me.Close()
         End Try

@@ -82,6 +82,7 @@ Public Class S10F_BELTEVIK_BKChungTuTheoMaPhi
             Call sec.aaSet_Control(Me, lg)
             Call sec.aaSetPermission(Me)
         Catch ex As Exception
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             If find = 0 Then find = 1
             Me.Close()
         End Try

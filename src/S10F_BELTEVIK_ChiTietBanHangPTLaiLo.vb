@@ -55,6 +55,7 @@ Public Class S10F_BELTEVIK_ChiTietBanHangPTLaiLo
             sec.aaSetPermission(Me)
         Catch ex As Exception ' Ngưng ctr nếu có xẩy ra lõi
             ' Closing here goes through Bỏ qua, so aaEventFinding reports a cancel.
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub

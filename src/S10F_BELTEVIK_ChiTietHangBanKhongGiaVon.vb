@@ -86,6 +86,7 @@ Public Class S10F_BELTEVIK_ChiTietHangBanKhongGiaVon
         Catch ex As Exception
             ' Closing here still raises aaEventFinding, possibly before the controls hold loaded
             ' values.
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             If find = 0 Then
                 find = 1
             End If

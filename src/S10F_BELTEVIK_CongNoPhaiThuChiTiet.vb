@@ -75,6 +75,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiThuChiTiet
             sec.aaSetPermission(Me)
         Catch ex As Exception
             ' Closing here still raises aaEventFinding through FormClosing.
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             If find = 0 Then find = 1
             Me.Close()
         End Try

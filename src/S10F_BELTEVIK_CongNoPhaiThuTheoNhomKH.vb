@@ -69,6 +69,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiThuTheoNhomKH
         Catch ex As Exception
             ' Closing here still raises aaEventFinding, with find set to the cancel result as
             ' Bỏ qua would set it.
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             If find = 0 Then find = 1
             Me.Close()
         End Try

@@ -54,8 +54,9 @@ Public Class S10F_BELTEVIK_CongNoPhaiTraChiTiet
             sec.aaSet_Control(Me, lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception
-            ' Any failure while loading the lists or applying permissions closes the dialog
-            ' without a message.
+            ' Any failure while loading the lists or applying permissions closes the dialog after
+            ' its message.
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             If find = 0 Then find = 1
             Me.Close()
         End Try

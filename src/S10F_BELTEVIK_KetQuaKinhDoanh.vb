@@ -48,6 +48,7 @@ Public Class S10F_BELTEVIK_KetQuaKinhDoanh
             sec.aaSet_Control(Me, Me.lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             If find = 0 Then find = 1
             Me.Close()
         End Try

@@ -87,6 +87,7 @@ Public Class S10F_BELTEVIK_NhapMuaNhomTheoNCC
         Catch ex As Exception
             ' Any failure while loading or applying permissions closes the dialog before it is
             ' shown.
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             If find = 0 Then
                 find = 1
             End If

@@ -93,6 +93,7 @@ Public Class S10F_BELTEVIK_NhapXuatTon
         Catch ex As Exception
             ' This close still raises aaEventFinding through FormClosing, with find set as for
             ' Cancel.
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             If find = 0 Then
                 find = 1
             End If

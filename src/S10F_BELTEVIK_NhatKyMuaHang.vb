@@ -42,6 +42,7 @@ Public Class S10F_BELTEVIK_NhatKyMuaHang
             sec.aaSet_Control(Me, lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             If find = 0 Then
                 find = 1
             End If

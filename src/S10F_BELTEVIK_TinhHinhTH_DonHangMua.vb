@@ -39,7 +39,8 @@ Public Class S10F_BELTEVIK_TinhHinhTH_DonHangMua
             sec.aaSet_Control(Me, Me.lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception
-            ' Any failure while loading closes the dialog without a message, reported as cancelled.
+            ' Any failure while loading closes the dialog after its message, reported as cancelled.
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             If Me.find = 0 Then Me.find = 1
             Me.Close()
         End Try

@@ -67,6 +67,7 @@ Public Class S10F_BELTEVIK_TonKho
             Call sec.aaSetPermission(Me)
         Catch ex As Exception
             ' Any failure while loading or applying permissions closes the dialog as cancelled.
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             If Me.find = 0 Then Me.find = 1
             Me.Close()
 

@@ -52,6 +52,7 @@ Public Class S10F_BELTEVIK_TongHopHangXuatTraTuKH
         Catch ex As Exception
             ' Closing here still raises aaEventFinding; a find of 0 becomes 1, as with Bỏ qua,
             ' so a failed load is not taken as Nhận.
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             If find = 0 Then find = 1
             Me.Close()
         End Try

@@ -85,6 +85,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiThuTheoChungTu
             sec.aaSetPermission(Me)
         Catch ex As Exception
             ' Closing here still raises aaEventFinding through FormClosing, marked as cancelled.
+            MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
             If find = 0 Then
                 find = 1
             End If
