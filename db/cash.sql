@@ -1,4 +1,4 @@
--- Cash book, bank book, expense and restaurant reports (issue 8).
+-- Cash book, bank book, expense and restaurant reports.
 -- Dates arrive as 'yyyyMMdd' text and are bound to DATE parameters; a blank (or NULL) code means all.
 -- Cash/bank balance follows the rule at the top of schema.sql (S10F_TonTien_SoQuy in common.sql);
 -- expenses are the payment vouchers (CCN/CKH/CTK) of S05T_ThuChiTien that carry an expense code;

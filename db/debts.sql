@@ -1,4 +1,4 @@
--- Receivable and payable reports (issue 7). Balances follow the rules at the top of schema.sql:
+-- Receivable and payable reports. Balances follow the rules at the top of schema.sql:
 -- opening balances come from S10F_LayCongNoDK_PhaiThu / _PhaiTra (common.sql), the moves of the
 -- period from the two views below, which list the same documents one row each.
 -- Dates arrive as 'yyyyMMdd' text and are bound to DATE parameters; a blank code means all.

@@ -1,4 +1,4 @@
--- Revenue, customer returns, sales-line export and birthday reminder (issue 5).
+-- Revenue, customer returns, sales-line export and birthday reminder.
 -- Revenue = sales invoices S04T_HoaDonBan of every kind (HDBH, HDBLe, HDNH). Dates arrive as 'yyyyMMdd' (into DATE).
 -- In the revenue reports TienHang = goods + time charge (TienHang + TienGio) and TienCK = line + table discounts
 -- (TienCK + CKBan), so that TongTien = TienHang - TienCK + PhiPhucVu + TienThue on every row.

@@ -1,4 +1,4 @@
--- Sales report procedures (issue 4). Parameters in the order the report forms add them; dates arrive as 'yyyyMMdd'.
+-- Sales report procedures. Parameters in the order the report forms add them; dates arrive as 'yyyyMMdd'.
 -- A blank code means all. Lines are those of S04T_HoaDonBan/S04T_HoaDonBanCT (every LoaiCT) dated pTuNgay..pDenNgay.
 -- Per item line: DoanhThu = ThanhTien (SoLuong*DonGia), TienVon = SoLuong*GiaVon,
 -- TongTien = DoanhThu - ChietKhau - ChietKhau2 + ThueGTGT.

@@ -1,4 +1,4 @@
--- Purchase and stock reports (issue 6). Stock moves follow the rules at the top of schema.sql, the same
+-- Purchase and stock reports. Stock moves follow the rules at the top of schema.sql, the same
 -- as S10F_TinhSLTonKho_DK (common.sql): the view below lists every move one row each (a transfer twice:
 -- out of MaKho, into MaKhoNhap; cancelled lines Huy=1 left out). Value: openings SoTien, purchase
 -- ThanhTien+ChiPhi, customer return and sale SoLuong*GiaVon, return to supplier and vouchers ThanhTien.

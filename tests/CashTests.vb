@@ -1,7 +1,7 @@
 ''' <summary>
-''' Cash, bank, expense and restaurant reports (issue 8) on tests/data/cash.sql: September 2025, openings from
+''' Cash, bank, expense and restaurant reports on tests/data/cash.sql: September 2025, openings from
 ''' August 2025. Cash TM in September: +500,000 -150,000 -80,000 +300,000 -120,000 (its opening may include
-''' other issues' TM documents, so only the moves are asserted); bank NH8A: 2,300,000 on 1/9, +700,000 -250,000.
+''' other data sets' TM documents, so only the moves are asserted); bank NH8A: 2,300,000 on 1/9, +700,000 -250,000.
 ''' Expenses: CP8A/BP8A 150,000, CP8B/BP8A 80,000, CP8A/BP8B 120,000, CP8B/BP8B 250,000.
 ''' Bills HD8-01 (2/9, clerk NV8A, waiter NV8C, KV8A, TM) 355,000; HD8-02 (2/9, NV8B, NV8C, KV8B, NH8A) 210,000;
 ''' HD8-03 (5/9, NV8A, NV8B, KV8B, TM) 110,000.

@@ -1,7 +1,7 @@
 Imports System.Reflection
 
 ''' <summary>
-''' Lookups and opening-balance functions of the database (issue 3) on tests/data/database.sql (2024, codes with 3).
+''' Lookups and opening-balance functions of the database on tests/data/database.sql (2024, codes with 3).
 ''' Every kind of document has one entry before 01/03/2024 and one on or after it.
 ''' </summary>
 Public Class DatabaseTests

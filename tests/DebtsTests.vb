@@ -1,10 +1,10 @@
 ''' <summary>
-''' Receivable and payable reports (issue 7) on tests/data/debts.sql, July 2025. KH7A: opening entry 1,000,000 and June
+''' Receivable and payable reports on tests/data/debts.sql, July 2025. KH7A: opening entry 1,000,000 and June
 ''' HD7-01 (500,000, 100,000 paid at sale) and receipt 300,000 -> opening 1,100,000; July HD7-02 800,000, return TH7-01
 ''' 50,000, receipt T7-02 200,000. KH7B: HD7-03 600,000 paid at sale. KH7C instalments: HD7-00 (June, 600,000) and HD7-04
 ''' (July, 1,200,000, deposit 200,000). NCC7A: opening 2,000,000, June MH7-01 1,000,000, payment 500,000 -> 2,500,000;
 ''' July MH7-02 1,500,000, return 100,000, payment 400,000. NCC7B: MH7-03 700,000 paid in full.
-''' Other issues' partners carry balances into July too, so reports over all partners are read for the 7 codes only.
+''' Other data sets' partners carry balances into July too, so reports over all partners are read for the 7 codes only.
 ''' </summary>
 Public Class DebtsTests
     Private Shared ReadOnly dDau As New Date(2025, 7, 1), dCuoi As New Date(2025, 7, 31)

@@ -1,7 +1,7 @@
 Imports System.Reflection
 
 ''' <summary>
-''' Drill-down (issue 11) on tests/data/drilldown.sql, November 2025: a double-click on a report row opens
+''' Drill-down on tests/data/drilldown.sql, November 2025: a double-click on a report row opens
 ''' the ledger / stock card of that partner / item or the document behind the row (lib/ChungTu windows),
 ''' and the stock count of S10F_BC_TonKho becomes receipt and issue lines.
 ''' </summary>

@@ -2,7 +2,7 @@ Imports System.Globalization
 Imports System.Reflection
 
 ''' <summary>
-''' F8 (Excel export, issue 9) and F9 (print preview, issue 10) of the reports, opened as the launcher opens
+''' F8 (Excel export) and F9 (print preview) of the reports, opened as the launcher opens
 ''' them, over the whole of 2025 (every area's data set of tests/data), with the codes a dialog requires.
 ''' Criteria are "control=value;...": combos by code, num* by number, rad* checked.
 ''' </summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Revenue, customer returns, sales-line export and birthday reports (issue 5) on tests/data/revenue.sql.
+''' Revenue, customer returns, sales-line export and birthday reports on tests/data/revenue.sql.
 ''' March 2025: 03/03 HD5-01 (goods 200,000, discount 5,000, VAT 19,500, total 214,500) and restaurant bill HD5-02
 ''' (goods 100,000, table discount 10,000, time 20,000, service 5,000, VAT 10,000, total 125,000); 10/03 HD5-03
 ''' (50,000, discounts 3,000, VAT 4,700, total 51,700). Returns TH5-01 (HH5A 2) and TH5-02 (HH5B 1, HH5C 1).

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Sales reports (issue 4) on tests/data/sales.sql, January 2025: HD4-1 05/01 KH4A NV4A (HH4A 10 x 100,000 discount 50,000;
+''' Sales reports on tests/data/sales.sql, January 2025: HD4-1 05/01 KH4A NV4A (HH4A 10 x 100,000 discount 50,000;
 ''' HH4C 5 x 200,000 discount2 20,000), HD4-2 12/01 KH4B NV4B in K4B (HH4A 4, HH4B 2; table discount 10,000),
 ''' HD4-3 20/01 retail KH4C (HH4D 3, service 10,000); HD4-4 01/02 lies outside. Return TH4-1 25/01 on HD4-1;
 ''' orders DDH4-001 (03/01, fulfilled by HD4-1 and HD4-4) and DDH4-002 (15/01, HD4-2).

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Purchase and stock reports (issue 6) on tests/data/stock.sql: May 2025, openings from April 2025.
+''' Purchase and stock reports on tests/data/stock.sql: May 2025, openings from April 2025.
 ''' Stock of the data: on 1/5 HH6A/K6A 8 (800,000), HH6B/K6A 20 (400,000); in May HH6A/K6A +5 bought
 ''' (600,000 with cost), -1 returned to the supplier (110,000), -3 moved to K6B (300,000); HH6A/K6B +3, -2 sold
 ''' (200,000); HH6B/K6A +10 bought (210,000), -4 issued (80,000), a cancelled transfer line of 5 ignored;

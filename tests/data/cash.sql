@@ -1,4 +1,4 @@
--- Issue 8 (cash/bank/expense/restaurant reports): documents of 2025-09, openings from documents of 2025-08, codes with 8.
+-- Cash/bank/expense/restaurant reports: documents of 2025-09, openings from documents of 2025-08, codes with 8.
 INSERT INTO S00T_HinhThucTT (HinhThuc, TenHinhThuc, Loai) VALUES ('NH8A', 'Ngân hàng 8A', 'NH'), ('NH8B', 'Ngân hàng 8B', 'NH');
 INSERT INTO S00T_ChiPhi (MaPhi, TenPhi) VALUES ('CP8A', 'Điện nước 8A'), ('CP8B', 'Văn phòng phẩm 8B');
 INSERT INTO S00T_BoPhan (MaBoPhan, TenBoPhan) VALUES ('BP8A', 'Phòng 8A'), ('BP8B', 'Phòng 8B');

@@ -1,4 +1,4 @@
--- Issue 3 (lookups and opening-balance functions): 2024 dates, codes with 3. Every function is asked at 2024-03-01;
+-- Lookups and opening-balance functions: 2024 dates, codes with 3. Every function is asked at 2024-03-01;
 -- each kind of document has one entry before that date and one after it, which must not count.
 INSERT INTO S00T_NhomHang (MaNhom, TenNhom) VALUES ('NH3A', 'Nhóm hàng 3A');
 INSERT INTO S00T_HangHoa (MaHang, TenHang, DVT, MaNhom) VALUES ('HH3A', 'Hàng 3A', 'Cái', 'NH3A');

@@ -1,5 +1,5 @@
--- Issue 7 (receivable/payable reports): documents of 2025-07, openings from documents of 2025-06, codes with 7.
--- Receipts and payments use the own bank account NH7 so the cash book of other issues stays untouched.
+-- Receivable/payable reports: documents of 2025-07, openings from documents of 2025-06, codes with 7.
+-- Receipts and payments use the own bank account NH7 so the cash book of the other data sets stays untouched.
 INSERT INTO S00T_NhomKH (MaNhom, TenNhom) VALUES ('N7A', 'Nhóm 7A'), ('N7B', 'Nhóm 7B');
 INSERT INTO S00T_KhachHang (MaKH, TenKH, MaNhom, DiaChi, LaKH, LaNCC) VALUES
   ('KH7A', 'Khách 7A', 'N7A', 'Hà Nội', 1, 0), ('KH7B', 'Khách 7B', 'N7A', '', 1, 0), ('KH7C', 'Khách 7C', 'N7B', '', 1, 0),

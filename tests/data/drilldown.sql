@@ -1,4 +1,4 @@
--- Issue 11 (drill-down): one document of each kind the reports open, all in 2025-11, codes with D.
+-- Drill-down: one document of each kind the reports open, all in 2025-11, codes with D.
 -- Stock of HHDA in KDA: +10 bought, -1 returned, +2 received, -1 issued, -2 moved to KDB, -3 sold (HDBH),
 -- -1 sold (HDBLe) = 4 (400,000); HHDB in KDA: +5 received = 5 (100,000).
 INSERT INTO S00T_NhomKH (MaNhom, TenNhom) VALUES ('NDA', 'Nhóm D');

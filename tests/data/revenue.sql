@@ -1,4 +1,4 @@
--- Issue 5 (revenue, customer returns, sales-line export, birthdays): March 2025, codes with 5. The month/year
+-- Revenue, customer returns, sales-line export, birthdays: March 2025, codes with 5. The month/year
 -- reports use Nov 2030 - Feb 2031, which no other data set touches. Cash sales (TienCoc) and the returns leave
 -- every KH5 receivable at 0; the expense goes through bank NH5 so no one else's cash balance moves.
 INSERT INTO S00T_NhomHang (MaNhom, TenNhom) VALUES ('NH5A', 'Đồ uống 5'), ('NH5B', 'Món ăn 5');

@@ -1,4 +1,4 @@
--- Issue 4 (sales reports): January 2025, codes prefixed 4. One February invoice lies outside the range.
+-- Sales reports: January 2025, codes prefixed 4. One February invoice lies outside the range.
 INSERT INTO S00T_NhomKH (MaNhom, TenNhom) VALUES ('N4KA', 'Nhóm khách 4A'), ('N4KB', 'Nhóm khách 4B');
 INSERT INTO S00T_KhachHang (MaKH, TenKH, MaNhom) VALUES ('KH4A', 'Khách 4A', 'N4KA'), ('KH4B', 'Khách 4B', 'N4KA'),
   ('KH4C', 'Khách 4C', 'N4KB');

@@ -1,6 +1,6 @@
--- Issue 6 (purchase and stock reports): documents of 2025-05, openings from documents of 2025-04, codes with 6.
+-- Purchase and stock reports: documents of 2025-05, openings from documents of 2025-04, codes with 6.
 -- Payables are settled on 2025-05-31 from the own bank account NH6 and the sale is paid at once, so
--- later debt and cash reports of other issues see nothing of this.
+-- later debt and cash reports of the other data sets see nothing of this.
 INSERT INTO S00T_NhomKH (MaNhom, TenNhom) VALUES ('N6', 'Nhà cung cấp 6');
 INSERT INTO S00T_KhachHang (MaKH, TenKH, MaNhom, LaKH, LaNCC) VALUES ('NCC6A', 'Nhà cung cấp 6A', 'N6', 0, 1),
   ('NCC6B', 'Nhà cung cấp 6B', 'N6', 0, 1), ('KH6A', 'Khách 6A', NULL, 1, 0);
