@@ -21,7 +21,7 @@ Public Class S10F_BELTEVIK_BCDoanhSoNhaHang
     ''' Runs on every close, including the one after a load error, so the caller always gets the
     ''' event with find as it stands.
     ''' </summary>
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+    Private Sub S10F_BELTEVIK_BCDoanhSoNhaHang_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         Me.Cursor = Cursors.WaitCursor ' Chuyen con tro thanh hinh mui ten dang quay
 
         ' Grouping code for the caller: 0 clerk, 1 waiter, 2 area, 3 payment method.

@@ -15,7 +15,7 @@ Public Class S10F_BELTEVIK_BCTongHopNhaHang
         Me.Close()
     End Sub
 
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_BCTongHopNhaHang_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = Cursors.WaitCursor
         ' Raised on every close, including Bỏ qua, Esc and a failed Load, so the listener must
         ' check bFind: 0 means confirmed.

@@ -61,7 +61,7 @@ Public Class S10F_BELTEVIK_BKChungTuTheoMaPhi
         If find = 0 Then find = 1
         Me.Close()
     End Sub
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub Sự_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' Handlers run synchronously inside RaiseEvent, so the wait cursor covers their work.
         Me.Cursor = Cursors.WaitCursor
         ' Raised on every close, including Escape, the Close button and a failed Load; handlers
@@ -76,7 +76,7 @@ Public Class S10F_BELTEVIK_BKChungTuTheoMaPhi
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub Sự_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             Call LoadData()
             Call sec.aaSet_Control(Me, lg)

@@ -32,7 +32,7 @@ Public Class S10F_BELTEVIK_BanHangNhomTheoKH
     ''' Raised on every close, whether by Nhận, Bỏ qua, the shortcuts or a failed load, so
     ''' subscribers always receive the current criteria and find value.
     ''' </summary>
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_BanHangNhomTheoKH_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = Cursors.WaitCursor
         RaiseEvent aaEventFinding(dtpTuNgay.aaValue, dtpDenNgay.aaValue, cboMaKH.aaValueCode, cboMaKho.aaValueCode, cboMaHang.aaValueCode, cboNhomKH.aaValueCode, find)
         Me.Cursor = Cursors.Default
@@ -60,7 +60,7 @@ Public Class S10F_BELTEVIK_BanHangNhomTheoKH
         o = objData
     End Sub
 
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub S10F_BELTEVIK_BanHangNhomTheoKH_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         ' Any error while loading or applying settings closes the form at once, which still raises
         ' aaEventFinding.
         Try

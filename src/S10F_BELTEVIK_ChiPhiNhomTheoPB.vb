@@ -55,14 +55,14 @@ Public Class S10F_BELTEVIK_ChiPhiNhomTheoPB
         If find = 0 Then find = 1
         Me.Close()
     End Sub
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_ChiPhiNhomTheoPB_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = Cursors.WaitCursor
         ' Raised on every close, including the close after a failed load, so the caller always
         ' gets the current values; closing without either button passes find unchanged.
         RaiseEvent aaEventFinding(dtpTuNgay.aaValue, dtpDenNgay.aaValue, CStr(cboPhongBan.aaValueCode), CStr(cboMaPhi.aaValueCode), find)
         Me.Cursor = Cursors.Default
     End Sub
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub S10F_BELTEVIK_ChiPhiNhomTheoPB_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             LoadData()
             sec.aaSet_Control(Me, lg)

@@ -18,7 +18,7 @@ Public Class S10F_BELTEVIK_ChiTietBanHangPTLaiLo
         End If
         Me.Close()
     End Sub
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_ChiTietBanHangPTLaiLo_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = Cursors.WaitCursor
         ' Raised on every close, including the close after a load error, so the caller must read
         ' bFind: 0 after Nhận, 1 after Bỏ qua.
@@ -46,7 +46,7 @@ Public Class S10F_BELTEVIK_ChiTietBanHangPTLaiLo
         lg = strLang
         o = objData
     End Sub
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub S10F_BELTEVIK_ChiTietBanHangPTLaiLo_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             ' This runs before the security calls, so a data error skips aaSet_Control and
             ' aaSetPermission.

@@ -74,7 +74,7 @@ Public Class S10F_BELTEVIK_ChiTietHangBanCoGiaVon
     ''' Runs on every close, including the one after a failed load, so the caller always gets
     ''' aaEventFinding; find tells it whether the user confirmed (0) or cancelled (1).
     ''' </summary>
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_ChiTietHangBanCoGiaVon_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Cursor = Cursors.WaitCursor
         RaiseEvent aaEventFinding(dtpTuNgay.aaValue, dtpDenNgay.aaValue, cboMaKH.aaValueCode, cboMaKho.aaValueCode, cboMaHang.aaValueCode, find)
         Cursor = Cursors.Default
@@ -90,7 +90,7 @@ Public Class S10F_BELTEVIK_ChiTietHangBanCoGiaVon
 
 #Region "Các sự kiện"
 
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub S10F_BELTEVIK_ChiTietHangBanCoGiaVon_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             LoadData()
             sec.aaSet_Control(Me, lg)

@@ -71,13 +71,13 @@ Public Class S10F_BELTEVIK_ChiTietHangBanKhongGiaVon
     ''' <summary>
     ''' Every way of closing the form ends here, so the event fires even after a failed load.
     ''' </summary>
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_ChiTietHangBanKhongGiaVon_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = Cursors.WaitCursor
         RaiseEvent aaEventFinding(dtpTuNgay.aaValue, dtpDenNgay.aaValue, cboMaKH.aaValueCode, cboMaKho.aaValueCode, cboMaHang.aaValueCode, find)
         Me.Cursor = Cursors.Default
     End Sub
 
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub S10F_BELTEVIK_ChiTietHangBanKhongGiaVon_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             LoadData()
             sec.aaSet_Control(Me, lg)

@@ -26,7 +26,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiThuChiTiet
     End Sub
 
 
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+    Private Sub S10F_BELTEVIK_CongNoPhaiThuChiTiet_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         Me.Cursor = Cursors.WaitCursor
         ' Raised on every close, including Escape, the cancel button and a failed load, so the
         ' caller must check bFind rather than assume a confirmed filter.
@@ -68,7 +68,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiThuChiTiet
     End Sub
 
 
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub S10F_BELTEVIK_CongNoPhaiThuChiTiet_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             LoadData()
             sec.aaSet_Control(Me, lg)

@@ -45,7 +45,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiThuChoKH
     End Sub
 #End Region
 #Region "Load Form"
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub S10F_BELTEVIK_CongNoPhaiThuChoKH_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' A failure here closes the form, which still raises aaEventFinding from FormClosing with
         ' find marked as dismissed.
         Try
@@ -103,7 +103,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiThuChoKH
     End Sub
 #End Region
 #Region "Event Find"
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_CongNoPhaiThuChoKH_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = Cursors.WaitCursor
         RaiseEvent aaEventFinding(dtpTuNgay.aaValue, dtpDenNgay.aaValue, CStr(cboMaKH.aaValueCode), find)
         Me.Cursor = Cursors.Default

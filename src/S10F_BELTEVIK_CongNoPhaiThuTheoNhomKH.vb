@@ -8,7 +8,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiThuTheoNhomKH
 
     Public Event aaEventFinding(ByVal TuNgay As Date, ByVal DenNgay As Date, ByVal KhachHang As String, ByVal NhomKH As String, ByVal bFind As Integer)
     '=========================================================================================
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_CongNoPhaiThuTheoNhomKH_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         '--Them doan code ben duoi nay khi can kiem tra khi bam vao nut Dong
         Me.Cursor = Cursors.WaitCursor
         ' Raised on every close, including the close after a load failure, so the caller always
@@ -61,7 +61,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiThuTheoNhomKH
         o = objData
     End Sub
 
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub S10F_BELTEVIK_CongNoPhaiThuTheoNhomKH_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             Call LoadData()
             sec.aaSet_Control(Me, lg)

@@ -48,7 +48,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiTraChiTiet
         o = objData
     End Sub
 
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub S10F_BELTEVIK_CongNoPhaiTraChiTiet_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             LoadData()
             sec.aaSet_Control(Me, lg)
@@ -106,7 +106,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiTraChiTiet
         Me.Close()
     End Sub
 
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_CongNoPhaiTraChiTiet_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Cursor = Cursors.WaitCursor
         RaiseEvent aaEventFinding(dtpTuNgay.aaValue, dtpDenNgay.aaValue, Me.cboMaKH.aaValueCode, find)
         Cursor = Cursors.Default

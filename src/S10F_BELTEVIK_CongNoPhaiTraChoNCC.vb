@@ -34,7 +34,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiTraChoNCC
         lg = strLang
         o = objData
     End Sub
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub S10F_BELTEVIK_CongNoPhaiTraChoNCC_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             Call LoadData()
             sec.aaSet_Control(Me, lg)
@@ -89,7 +89,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiTraChoNCC
     ''' Raised on every close, including the close after a failed Load, so the caller always
     ''' receives the current find value: 0 after Nhận, nonzero after Bỏ qua.
     ''' </summary>
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_CongNoPhaiTraChoNCC_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = Cursors.WaitCursor
         RaiseEvent aaEventFinding(dtpTuNgay.aaValue, dtpDenNgay.aaValue, CStr(cboMaKH.aaValueCode), find)
         Me.Cursor = Cursors.Default

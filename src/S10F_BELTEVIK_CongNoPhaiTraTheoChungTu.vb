@@ -24,7 +24,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiTraTheoChungTu
         Me.Close()
     End Sub
 
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_CongNoPhaiTraTheoChungTu_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = Cursors.WaitCursor
         ' Raised on every close, including cancel and a failed load, so the handler must check
         ' bFind: 0 means confirmed, 1 means cancelled. CInt needs txtHienThiHD to hold a number;
@@ -54,7 +54,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiTraTheoChungTu
         o = objData
     End Sub
 
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub S10F_BELTEVIK_CongNoPhaiTraTheoChungTu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             LoadData()
             sec.aaSet_Control(Me, lg)

@@ -28,7 +28,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiTraTheoNhomNCC
     ''' Runs on every close, including the close after a failed Load, so the caller always receives
     ''' the event; find is 0 for Nhận and 1 for Bỏ qua.
     ''' </summary>
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_CongNoPhaiTraTheoNhomNCC_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = Cursors.WaitCursor
         ' An empty code from the blank first row means no supplier or group filter.
         RaiseEvent aaEventFinding(dtpTuNgay.aaValue, dtpDenNgay.aaValue, CStr(cboMaKH.aaValueCode), CStr(cboNhomKH.aaValueCode), find)
@@ -61,7 +61,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiTraTheoNhomNCC
         o = objData
     End Sub
 
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub S10F_BELTEVIK_CongNoPhaiTraTheoNhomNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             Call LoadData()
             sec.aaSet_Control(Me, lg)

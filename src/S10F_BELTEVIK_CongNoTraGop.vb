@@ -29,7 +29,7 @@ Public Class S10F_BELTEVIK_CongNoTraGop
         o = objData
     End Sub
     
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub S10F_BELTEVIK_CongNoTraGop_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             'Load giá trị ban đầu cho các control
             Call LoadData()
@@ -59,7 +59,7 @@ Public Class S10F_BELTEVIK_CongNoTraGop
         If find = 0 Then find = 1
         Me.Close()
     End Sub
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_CongNoTraGop_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = Cursors.WaitCursor
         ' Raised on every close, including the close after a load failure, so listeners always get
         ' this event and must check bFind.

@@ -47,7 +47,7 @@ Public Class S10F_BELTEVIK_DoanhSoTheoNVKD
         Me.Close()
     End Sub
 
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_DoanhSoTheoNVKD_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Cursor = Cursors.WaitCursor
         ' Every close path reaches here, including a failed load, so the event always carries the
         ' current find value.
@@ -56,7 +56,7 @@ Public Class S10F_BELTEVIK_DoanhSoTheoNVKD
 
     End Sub
 
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub S10F_BELTEVIK_DoanhSoTheoNVKD_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             LoadData()
             sec.aaSet_Control(Me, lg)

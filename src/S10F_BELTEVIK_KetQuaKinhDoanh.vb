@@ -34,7 +34,7 @@ Public Class S10F_BELTEVIK_KetQuaKinhDoanh
 #End Region
 
 #Region "Sự kiện"
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_KetQuaKinhDoanh_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = System.Windows.Forms.Cursors.WaitCursor
         ' Raised on every close, including a failed load, so the caller always gets the dates;
         ' bFind is 0 after Nhận and nonzero after Bỏ qua.
@@ -42,7 +42,7 @@ Public Class S10F_BELTEVIK_KetQuaKinhDoanh
         Me.Cursor = System.Windows.Forms.Cursors.Default
     End Sub
 
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub S10F_BELTEVIK_KetQuaKinhDoanh_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             LoadData()
             sec.aaSet_Control(Me, Me.lg)

@@ -36,7 +36,7 @@ Public Class S10F_BELTEVIK_NhapMuaNhomTheoNCC
     ''' Raised on every close, including the close after a failed Load, so listeners always get a
     ''' call and must read bFind to tell confirm from cancel.
     ''' </summary>
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_NhapMuaNhomTheoNCC_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = Cursors.WaitCursor
         RaiseEvent aaEventFinding(dtpTuNgay.aaValue, dtpDenNgay.aaValue, cboMaKH.aaValueCode, _
                                         cboMaKho.aaValueCode, cboMaHang.aaValueCode, find)
@@ -79,7 +79,7 @@ Public Class S10F_BELTEVIK_NhapMuaNhomTheoNCC
 
 #Region "- Form Load -"
 
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub S10F_BELTEVIK_NhapMuaNhomTheoNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             LoadData()
             sec.aaSet_Control(Me, Me.lg)

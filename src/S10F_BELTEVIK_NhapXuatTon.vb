@@ -41,7 +41,7 @@ Public Class S10F_BELTEVIK_NhapXuatTon
 
 #Region "Khai bao su kien form"
 
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_NhapXuatTon_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = Cursors.WaitCursor
         Dim CoCK As Integer
         If chkCoCK.aaChecked = True Then
@@ -85,7 +85,7 @@ Public Class S10F_BELTEVIK_NhapXuatTon
         o = objData
     End Sub
 
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub S10F_BELTEVIK_NhapXuatTon_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             Call LoadData()
             sec.aaSet_Control(Me, lg)

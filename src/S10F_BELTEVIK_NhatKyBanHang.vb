@@ -27,7 +27,7 @@ Public Class S10F_BELTEVIK_NhatKyBanHang
     ''' Every close raises aaEventFinding, including Nhận, Bỏ qua and a failed load; find is 0 after
     ''' Nhận, nonzero after Bỏ qua.
     ''' </summary>
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+    Private Sub S10F_BELTEVIK_NhatKyBanHang_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         Me.Cursor = Cursors.WaitCursor
         RaiseEvent aaEventFinding(dtpTuNgay.aaValue, dtpDenNgay.aaValue, CStr(cboMaKH.aaValueCode), txtSoPhieu.aaText, txtSoHoaDon.aaText, find)
         Me.Cursor = Cursors.Default
@@ -57,7 +57,7 @@ Public Class S10F_BELTEVIK_NhatKyBanHang
         o = objData
     End Sub
 
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub S10F_BELTEVIK_NhatKyBanHang_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             LoadData()
             sec.aaSet_Control(Me, lg)

@@ -36,7 +36,7 @@ Public Class S10F_BELTEVIK_NhatKyMuaHang
         lg = strLang
         o = objData
     End Sub
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub S10F_BELTEVIK_NhatKyMuaHang_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             LoadData()
             sec.aaSet_Control(Me, lg)
@@ -104,7 +104,7 @@ Public Class S10F_BELTEVIK_NhatKyMuaHang
     End Sub
 #End Region
 #Region "Sự kiện khi close"
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_NhatKyMuaHang_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = Cursors.WaitCursor
         ' Raised on every close, including the close after a failed load, so handlers must check
         ' the flag before using the criteria.

@@ -26,7 +26,7 @@ Public Class S10F_BELTEVIK_SoChiTietHangHoa
     ''' <summary>
     ''' Every close raises the event with the current flag, including the close after a failed load.
     ''' </summary>
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_SoChiTietHangHoa_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Cursor = Cursors.WaitCursor
         RaiseEvent aaEventFinding(dtpTuNgay.aaValue, dtpDenNgay.aaValue, CStr(cboMaKho.aaValueCode), CStr(cboMaHang.aaValueCode), find)
         Cursor = Cursors.Default
@@ -77,7 +77,7 @@ Public Class S10F_BELTEVIK_SoChiTietHangHoa
 #End Region
 
 
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub S10F_BELTEVIK_SoChiTietHangHoa_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             LoadData()
             sec.aaSet_Control(Me, lg)

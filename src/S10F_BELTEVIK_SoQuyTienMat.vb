@@ -31,7 +31,7 @@ Public Class S10F_BELTEVIK_SoQuyTienMat
     ''' <summary>
     ''' Every close raises the result, including Esc and the close after a failed load.
     ''' </summary>
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_SoQuyTienMat_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = Cursors.WaitCursor
         RaiseEvent aaEventFinding(dtpTuNgay.aaValue, dtpDenNgay.aaValue, cboHinhThuc.aaValueCode, cboHinhThuc.aaValueName, find)
         Me.Cursor = Cursors.Default
@@ -61,7 +61,7 @@ Public Class S10F_BELTEVIK_SoQuyTienMat
         o = objData
     End Sub
 
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub S10F_BELTEVIK_SoQuyTienMat_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             LoadData()
             sec.aaSet_Control(Me, lg)

@@ -31,7 +31,7 @@ Public Class S10F_BELTEVIK_SoQuyTienNH
     ''' <summary>
     ''' Every close path, including a failed load, reports through the event here.
     ''' </summary>
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_SoQuyTienNH_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = Cursors.WaitCursor
         RaiseEvent aaEventFinding(dtpTuNgay.aaValue, dtpDenNgay.aaValue, cboHinhThuc.aaValueCode, cboHinhThuc.aaValueName, find)
         Me.Cursor = Cursors.Default
@@ -59,7 +59,7 @@ Public Class S10F_BELTEVIK_SoQuyTienNH
         o = objData
     End Sub
 
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub S10F_BELTEVIK_SoQuyTienNH_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             LoadData()
         Catch ex As Exception

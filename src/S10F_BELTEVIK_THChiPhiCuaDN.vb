@@ -34,7 +34,7 @@ Public Class S10F_BELTEVIK_THChiPhiCuaDN
 
 #Region "Sub va Funtion chi tiet"
 
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_THChiPhiCuaDN_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
         Me.Cursor = Cursors.WaitCursor
         RaiseEvent aaEventFinding(dtpTuNgay.aaValue, dtpDenNgay.aaValue, CStr(cboMaPhi.aaValueCode), find)
@@ -65,7 +65,7 @@ Public Class S10F_BELTEVIK_THChiPhiCuaDN
         lg = strLang
         o = objData
     End Sub
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+    Private Sub S10F_BELTEVIK_THChiPhiCuaDN_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
         Try
             Me.LoadData()
             sec.aaSet_Control(Me, lg)

@@ -38,7 +38,7 @@ Public Class S10F_BELTEVIK_TheKho
         lg = strLang
         o = objData
     End Sub
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub S10F_BELTEVIK_TheKho_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
 
             LoadData() 'Load cac doi tuong xu ly du lieu
@@ -81,7 +81,7 @@ Public Class S10F_BELTEVIK_TheKho
         Me.Close()
     End Sub
 
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_TheKho_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = Cursors.WaitCursor
         ' Raised from FormClosing so every way of closing, not just the two buttons, reports the
         ' current choices and flag.

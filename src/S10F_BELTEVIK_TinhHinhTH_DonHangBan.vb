@@ -49,7 +49,7 @@ Public Class S10F_BELTEVIK_TinhHinhTH_DonHangBan
 
     End Sub
 
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub S10F_BELTEVIK_TinhHinhTH_DonHangBan_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             Call LoadData()
             sec.aaSet_Control(Me, lg)
@@ -84,7 +84,7 @@ Public Class S10F_BELTEVIK_TinhHinhTH_DonHangBan
         Me.Close()
     End Sub
 
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_TinhHinhTH_DonHangBan_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = Cursors.WaitCursor
         ' Every close path reaches here, including Escape and a failed Load, so the caller always
         ' gets one event; bFind tells it whether to run the report.

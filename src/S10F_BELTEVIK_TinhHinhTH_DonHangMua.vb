@@ -33,7 +33,7 @@ Public Class S10F_BELTEVIK_TinhHinhTH_DonHangMua
         o = objData
     End Sub
 
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub S10F_BELTEVIK_TinhHinhTH_DonHangMua_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             Me.LoadData()
             sec.aaSet_Control(Me, Me.lg)
@@ -74,7 +74,7 @@ Public Class S10F_BELTEVIK_TinhHinhTH_DonHangMua
 #End Region
 
 #Region "Chuẩn bị dữ liệu trước khi đóng Form"
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+    Private Sub S10F_BELTEVIK_TinhHinhTH_DonHangMua_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         Me.Cursor = Cursors.WaitCursor
         ' The event fires on every close, not only from the buttons, so the caller must read bFind
         ' to tell the outcome: 0 means confirmed, anything else means cancelled.

@@ -31,7 +31,7 @@ Public Class S10F_BELTEVIK_TonKho
     ''' Runs on every close, including the one after a failed load, so the caller always receives
     ''' the event with the current flag.
     ''' </summary>
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_TonKho_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = Cursors.WaitCursor
         RaiseEvent aaEventFinding(dtpDenNgay.aaValue, CStr(cboMaKho.aaValueCode), CStr(cboMaKho.aaValueName), CStr(cboMaHang.aaValueCode), Me.find)
         Me.Cursor = Cursors.Default
@@ -60,7 +60,7 @@ Public Class S10F_BELTEVIK_TonKho
         lg = strLang
         o = objData
     End Sub
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub S10F_BELTEVIK_TonKho_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             Call LoadData()
             Call sec.aaSet_Control(Me, lg)

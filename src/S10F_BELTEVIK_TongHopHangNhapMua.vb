@@ -39,7 +39,7 @@ Public Class S10F_BELTEVIK_TongHopHangNhapMua
     ''' <summary>
     ''' Every close path ends here, including Esc, Ctrl+N and the close after a failed load.
     ''' </summary>
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_TongHopHangNhapMua_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = Cursors.WaitCursor
         RaiseEvent aaEventFinding(dtpTuNgay.aaValue, dtpDenNgay.aaValue, CStr(cboMaKH.aaValueCode), CStr(cboMaKho.aaValueCode), CStr(cboMaHang.aaValueCode), find)
         Me.Cursor = Cursors.Default
@@ -97,7 +97,7 @@ Public Class S10F_BELTEVIK_TongHopHangNhapMua
     ''' Any failure while loading or applying settings closes the form, which still raises
     ''' aaEventFinding.
     ''' </summary>
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub S10F_BELTEVIK_TongHopHangNhapMua_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             LoadData()
             sec.aaSet_Control(Me, lg)

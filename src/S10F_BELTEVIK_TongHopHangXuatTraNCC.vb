@@ -22,7 +22,7 @@ Public Class S10F_BELTEVIK_TongHopHangXuatTraNCC
         End If
         Me.Close()
     End Sub
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_TongHopHangXuatTraNCC_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = Cursors.WaitCursor
 
         ' Raised on every close, including the one after a failed load, so the listener always
@@ -53,7 +53,7 @@ Public Class S10F_BELTEVIK_TongHopHangXuatTraNCC
         o = objData
     End Sub
 
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub S10F_BELTEVIK_TongHopHangXuatTraNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             LoadData()
             sec.aaSet_Control(Me, lg)

@@ -11,7 +11,7 @@ Public Class S10F_BELTEVIK_TongHopHangXuatTraTuKH
         If find = 0 Then find = 1
         Me.Close()
     End Sub
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_TongHopHangXuatTraTuKH_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = Cursors.WaitCursor
         ' Every close path passes through here, including Esc, Ctrl+N and a failed load, so the
         ' listener always gets the criteria and find. A find of 0 means Nhận was pressed.
@@ -44,7 +44,7 @@ Public Class S10F_BELTEVIK_TongHopHangXuatTraTuKH
         lg = strLang
         o = objData
     End Sub
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub S10F_BELTEVIK_TongHopHangXuatTraTuKH_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             LoadData()
             sec.aaSet_Control(Me, lg)

@@ -23,7 +23,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiThuTheoChungTu
         Me.Close()
     End Sub
 
-    Private Sub S00F_BELTEVIK_BangGia_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub S10F_BELTEVIK_CongNoPhaiThuTheoChungTu_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Me.Cursor = Cursors.WaitCursor
         ' Raised on every close, including a failed load, so the listener always receives the
         ' criteria. bFind is 0 after Nhận and nonzero after Bỏ qua. The settled-invoice text is
@@ -78,7 +78,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiThuTheoChungTu
          
     End Sub
 
-    Private Sub S03F_BELTEVIK_PhieuTraHangNCC_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub S10F_BELTEVIK_CongNoPhaiThuTheoChungTu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             Me.LoadData()
             sec.aaSet_Control(Me, lg)
