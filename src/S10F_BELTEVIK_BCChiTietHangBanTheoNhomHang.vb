@@ -72,8 +72,7 @@ Public Class S10F_BELTEVIK_BCChiTietHangBanTheoNhomHang
             ' Any failure in loading data or applying language or permissions closes the form.
             ' This still raises aaEventFinding, with find marking the dialog as cancelled.
             MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
-            If find = 0 Then find = 1
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
 
     End Sub

@@ -86,8 +86,7 @@ Public Class S10F_BELTEVIK_BCDoanhSoNhaHang
 
         Catch ex As Exception
             MessageBox.Show(ex.Message)
-            If find = 0 Then find = 1
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
 

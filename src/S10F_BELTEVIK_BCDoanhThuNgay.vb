@@ -70,10 +70,7 @@ Public Class S10F_BELTEVIK_BCDoanhThuNgay
         Catch ex As Exception
             ' Closing here still raises aaEventFinding, with find set to a nonzero (cancel) value.
             MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
-            If find = 0 Then
-                find = 1
-            End If
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
 

@@ -63,10 +63,9 @@ Public Class S10F_BELTEVIK_BCTongHopNhaHang
             sec.aaSet_Control(Me, lg)
             sec.aaSetPermission(Me)
         Catch ex As Exception
-            ' Closing here still raises aaEventFinding with the current SelectType.
+            ' Closing through Bỏ qua still raises aaEventFinding, as a cancel.
             MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
-            If SelectType = 0 Then SelectType = 1
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
 

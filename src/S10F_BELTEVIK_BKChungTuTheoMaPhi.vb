@@ -83,8 +83,7 @@ Public Class S10F_BELTEVIK_BKChungTuTheoMaPhi
             Call sec.aaSetPermission(Me)
         Catch ex As Exception
             MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
-            If find = 0 Then find = 1
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
     ''' <summary>

@@ -72,8 +72,7 @@ Public Class S10F_BELTEVIK_ChiPhiNhomTheoPB
             ' Any error in loading or applying permissions closes the form, which still raises the
             ' finding event, reported the same way as a cancel.
             MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
-            If find = 0 Then find = 1
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
     Private Sub MyFrom_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown

@@ -98,10 +98,7 @@ Public Class S10F_BELTEVIK_ChiTietHangBanCoGiaVon
         Catch ex As Exception
             ' Closing here still raises aaEventFinding, passed back as a cancel.
             MessageBox.Show(ex.Message)
-            If find = 0 Then
-                find = 1
-            End If
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
     Private Sub MyFrom_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown

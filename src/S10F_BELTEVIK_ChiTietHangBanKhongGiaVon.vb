@@ -87,10 +87,7 @@ Public Class S10F_BELTEVIK_ChiTietHangBanKhongGiaVon
             ' Closing here still raises aaEventFinding, possibly before the controls hold loaded
             ' values.
             MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
-            If find = 0 Then
-                find = 1
-            End If
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
 

@@ -76,8 +76,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiThuChiTiet
         Catch ex As Exception
             ' Closing here still raises aaEventFinding through FormClosing.
             MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
-            If find = 0 Then find = 1
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
 

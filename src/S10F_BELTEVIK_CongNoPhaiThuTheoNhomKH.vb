@@ -70,8 +70,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiThuTheoNhomKH
             ' Closing here still raises aaEventFinding, with find set to the cancel result as
             ' Bỏ qua would set it.
             MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
-            If find = 0 Then find = 1
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
     '------------------------------------------------------

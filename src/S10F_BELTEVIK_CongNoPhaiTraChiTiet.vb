@@ -57,8 +57,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiTraChiTiet
             ' Any failure while loading the lists or applying permissions closes the dialog after
             ' its message.
             MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
-            If find = 0 Then find = 1
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
 

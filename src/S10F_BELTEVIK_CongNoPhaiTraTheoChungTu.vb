@@ -62,8 +62,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiTraTheoChungTu
         Catch ex As Exception
             ' Closing here still raises aaEventFinding through FormClosing.
             MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
-            If (find = 0) Then find = 1
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
 

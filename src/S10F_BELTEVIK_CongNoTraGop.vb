@@ -40,8 +40,7 @@ Public Class S10F_BELTEVIK_CongNoTraGop
         Catch ex As Exception
             ' This close still raises aaEventFinding, reported the same way as a cancel.
             MessageBox.Show(ex.Message)
-            If find = 0 Then find = 1
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
 

@@ -63,10 +63,7 @@ Public Class S10F_BELTEVIK_DoanhSoTheoNVKD
             sec.aaSetPermission(Me)
         Catch ex As Exception
             MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
-            If find = 0 Then
-                find = 1
-            End If
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
 

@@ -49,8 +49,7 @@ Public Class S10F_BELTEVIK_KetQuaKinhDoanh
             sec.aaSetPermission(Me)
         Catch ex As Exception
             MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
-            If find = 0 Then find = 1
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
     Private Sub MyFrom_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown

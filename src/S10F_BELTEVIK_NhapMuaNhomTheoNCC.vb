@@ -88,10 +88,7 @@ Public Class S10F_BELTEVIK_NhapMuaNhomTheoNCC
             ' Any failure while loading or applying permissions closes the dialog before it is
             ' shown.
             MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
-            If find = 0 Then
-                find = 1
-            End If
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
             Exit Sub
         End Try
     End Sub

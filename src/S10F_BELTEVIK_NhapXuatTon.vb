@@ -94,10 +94,7 @@ Public Class S10F_BELTEVIK_NhapXuatTon
             ' This close still raises aaEventFinding through FormClosing, with find set as for
             ' Cancel.
             MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
-            If find = 0 Then
-                find = 1
-            End If
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
 

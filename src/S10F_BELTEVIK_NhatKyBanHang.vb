@@ -65,10 +65,7 @@ Public Class S10F_BELTEVIK_NhatKyBanHang
         Catch ex As Exception
             MessageBox.Show(ex.Message)
             ' The close still raises aaEventFinding; find is made nonzero, as after Bỏ qua.
-            If find = 0 Then
-                find = 1
-            End If
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
 

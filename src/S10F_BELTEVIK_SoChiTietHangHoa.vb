@@ -84,10 +84,7 @@ Public Class S10F_BELTEVIK_SoChiTietHangHoa
             sec.aaSetPermission(Me)
         Catch ex As Exception
             MessageBox.Show(ex.Message)
-            If find = 0 Then
-                find = 1
-            End If
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
 
     End Sub

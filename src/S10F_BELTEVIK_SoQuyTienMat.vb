@@ -68,8 +68,7 @@ Public Class S10F_BELTEVIK_SoQuyTienMat
             sec.aaSetPermission(Me)
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
-            If find = 0 Then find = 1
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
 
     End Sub

@@ -64,8 +64,7 @@ Public Class S10F_BELTEVIK_SoQuyTienNH
             LoadData()
         Catch ex As Exception
             MsgBox(ex.Message, , "Thong Bao")
-            If find = 0 Then find = 1
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
             Exit Sub
         End Try
     End Sub

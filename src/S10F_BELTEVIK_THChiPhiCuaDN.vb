@@ -74,8 +74,7 @@ Public Class S10F_BELTEVIK_THChiPhiCuaDN
             ' Closing here still raises aaEventFinding through FormClosing, with a nonzero
             ' find value so the filter counts as dismissed.
             MessageBox.Show(ex.Message)
-            If find = 0 Then find = 1
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
     Private Sub MyFrom_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown

@@ -47,8 +47,7 @@ Public Class S10F_BELTEVIK_TheKho
         Catch ex As Exception
             ' Any failure while loading shows the error and closes the form as a cancel.
             MsgBox(ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
-            If find = 0 Then find = 1
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
 
     End Sub

@@ -57,8 +57,7 @@ Public Class S10F_BELTEVIK_TinhHinhTH_DonHangBan
         Catch ex As Exception
             ' This close still raises aaEventFinding through FormClosing, marked as not confirmed.
             MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
-            If find = 0 Then find = 1
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
 

@@ -41,8 +41,7 @@ Public Class S10F_BELTEVIK_TinhHinhTH_DonHangMua
         Catch ex As Exception
             ' Any failure while loading closes the dialog after its message, reported as cancelled.
             MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
-            If Me.find = 0 Then Me.find = 1
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
 

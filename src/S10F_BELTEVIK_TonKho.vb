@@ -68,8 +68,7 @@ Public Class S10F_BELTEVIK_TonKho
         Catch ex As Exception
             ' Any failure while loading or applying permissions closes the dialog as cancelled.
             MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
-            If Me.find = 0 Then Me.find = 1
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
 
         End Try
     End Sub

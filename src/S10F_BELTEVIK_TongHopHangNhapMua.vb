@@ -104,8 +104,7 @@ Public Class S10F_BELTEVIK_TongHopHangNhapMua
             sec.aaSetPermission(Me)
         Catch ex As Exception
             MessageBox.Show(ex.Message)
-            If find = 0 Then find = 1
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
 

@@ -53,8 +53,7 @@ Public Class S10F_BELTEVIK_TongHopHangXuatTraTuKH
             ' Closing here still raises aaEventFinding; a find of 0 becomes 1, as with Bỏ qua,
             ' so a failed load is not taken as Nhận.
             MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
-            If find = 0 Then find = 1
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
     Private Sub MyFrom_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown

@@ -75,8 +75,7 @@ Public Class S10F_BELTEVIK_TraMon
             ' A failure in loading or security setup closes the form, which still raises
             ' aaEventFinding.
             MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
-            If find = 0 Then find = 1
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
 

@@ -86,10 +86,7 @@ Public Class S10F_BELTEVIK_CongNoPhaiThuTheoChungTu
         Catch ex As Exception
             ' Closing here still raises aaEventFinding through FormClosing, marked as cancelled.
             MsgBox("Lỗi:" & ex.Message, MsgBoxStyle.OkOnly, "Thong Bao")
-            If find = 0 Then
-                find = 1
-            End If
-            Me.Close()
+            btnBoQua_Click(Nothing, Nothing)
         End Try
     End Sub
 
