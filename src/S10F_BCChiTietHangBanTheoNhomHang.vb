@@ -189,8 +189,7 @@ Public Class S10F_BCChiTietHangBanTheoNhomHang
     Private Sub btnF6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' This dialog is modeless and opened with mode 2. Assigning it to the WithEvents field
         ' rewires the handler, so each later search reloads this same form.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_BCChiTietHangBanTheoNhomHang(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

@@ -182,8 +182,7 @@ Public Class S10F_BCDoanhSoNhaHang
     Private Sub btnF6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Assigning the WithEvents field moves the handler to the new, modeless instance. Each
         ' search from it reloads the grid in place.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_BCDoanhSoNhaHang(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

@@ -137,8 +137,7 @@ Public Class S10F_BCDoanhThuNgay
     Private Sub btnF6_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' This dialog is non-modal. Assigning it to the WithEvents field moves event handling to
         ' the new instance.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_BCDoanhThuNgay(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

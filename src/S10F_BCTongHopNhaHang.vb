@@ -175,8 +175,7 @@ Public Class S10F_BCTongHopNhaHang
     Private Sub btnF6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Reassigning the WithEvents field moves the handler to the new dialog. This one is shown
         ' non-modally through the mode-2 constructor.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_BCTongHopNhaHang(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

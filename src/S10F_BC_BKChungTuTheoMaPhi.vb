@@ -178,8 +178,7 @@ Public Class S10F_BC_BKChungTuTheoMaPhi
     Private Sub btnF6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Reassigning this WithEvents field moves the handler to the new non-modal dialog, and
         ' each search then reloads the grid.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_BKChungTuTheoMaPhi(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

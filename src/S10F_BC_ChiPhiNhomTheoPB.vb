@@ -218,8 +218,7 @@ Public Class S10F_BC_ChiPhiNhomTheoPB
 
         ' This constructor takes an extra first argument and shows the dialog modeless. Each
         ' search raises aaEventFinding again and re-queries.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_ChiPhiNhomTheoPB(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

@@ -161,8 +161,7 @@ Public Class S10F_BC_ChiTietBanHangPTLaiLo
     Private Sub btnF6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' A second search opens non-modally. Its result comes back through the same event handler,
         ' which reloads dtDuLieu and the grid.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_ChiTietBanHangPTLaiLo(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

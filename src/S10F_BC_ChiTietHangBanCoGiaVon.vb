@@ -161,8 +161,7 @@ Partial Class S10F_BC_ChiTietHangBanCoGiaVon
     Private Sub btnF6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' The new dialog replaces aaEventFinding, so its event reaches the same handler and
         ' refills this grid while the form stays open.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_ChiTietHangBanCoGiaVon(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

@@ -180,8 +180,7 @@ Public Class S10F_BC_ChiTietHangBanKhongGiaVon
     Private Sub btnF6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Assigning the WithEvents field moves the handler to the new dialog, so its results come
         ' back through aaEventFinding_aaEventFinding.
-        If Me.aaEventFinding IsNot Nothing AndAlso Not Me.aaEventFinding.IsDisposed AndAlso Me.aaEventFinding.Visible Then Me.aaEventFinding.Activate() : Exit Sub
-        If Me.aaEventFinding IsNot Nothing Then Me.aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(Me.aaEventFinding) Then Exit Sub
         Me.aaEventFinding = New S10F_BELTEVIK_ChiTietHangBanKhongGiaVon(2, o, Me.sec, lg)
         Me.aaEventFinding.Show()
     End Sub

@@ -235,8 +235,7 @@ Public Class S10F_BC_CongNoPhaiThuChiTiet
     Private Sub btnF6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Mode 2 opens the dialog without blocking. Its event then reloads this form's grid in
         ' place.
-        If Me.aaEventFinding IsNot Nothing AndAlso Not Me.aaEventFinding.IsDisposed AndAlso Me.aaEventFinding.Visible Then Me.aaEventFinding.Activate() : Exit Sub
-        If Me.aaEventFinding IsNot Nothing Then Me.aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(Me.aaEventFinding) Then Exit Sub
         Me.aaEventFinding = New S10F_BELTEVIK_CongNoPhaiThuChiTiet(2, o, sec, lg)
 
         aaEventFinding.Show()

@@ -162,8 +162,7 @@ Public Class S10F_BC_CongNoPhaiThuChoKH
     ''' event, which refreshes the grid in place.
     ''' </summary>
     Private Sub btnF6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnF6.Click
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_CongNoPhaiThuChoKH(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

@@ -183,8 +183,7 @@ Public Class S10F_BC_CongNoPhaiThuTheoChungTu
     Private Sub btnF6_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Assigning a new dialog to the WithEvents field moves the handler to it, so a repeated
         ' search reloads the grid through the same event.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_CongNoPhaiThuTheoChungTu(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

@@ -159,8 +159,7 @@ Public Class S10F_BC_CongNoPhaiThuTheoNhomKH
     Private Sub btnF6_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' This dialog is modeless. Its event reloads the grid in place each time a search is
         ' raised.
-        If Me.aaEventFinding IsNot Nothing AndAlso Not Me.aaEventFinding.IsDisposed AndAlso Me.aaEventFinding.Visible Then Me.aaEventFinding.Activate() : Exit Sub
-        If Me.aaEventFinding IsNot Nothing Then Me.aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(Me.aaEventFinding) Then Exit Sub
         Me.aaEventFinding = New S10_BaoCao.S10F_BELTEVIK_CongNoPhaiThuTheoNhomKH(2, o, sec, lg)
         Me.aaEventFinding.Show()
     End Sub

@@ -225,8 +225,7 @@ Public Class S10F_BC_CongNoPhaiTraChiTiet
     Private Sub btnF6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Assigning the WithEvents field moves the aaEventFinding handler to this new instance.
         ' Results arrive later through that event, since Show does not block.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_CongNoPhaiTraChiTiet(2, o, sec, lg)
         aaEventFinding.Show()
 

@@ -149,8 +149,7 @@ Public Class S10F_BC_CongNoPhaiTraChoNCC
     Private Sub btnF6_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Mode 2 is shown non-modally. Reassigning the WithEvents field moves the handler to the
         ' new dialog, and its event reloads the grid in place.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_CongNoPhaiTraChoNCC(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

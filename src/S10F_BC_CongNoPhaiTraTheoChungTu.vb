@@ -131,8 +131,7 @@ Public Class S10F_BC_CongNoPhaiTraTheoChungTu
     Private Sub btnF6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Mode 2 opens the filter non-modally. Reassigning the WithEvents field moves the handler
         ' to the new dialog, so later searches reload this same form.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_CongNoPhaiTraTheoChungTu(CInt(2), o, sec, lg)
         aaEventFinding.Show()
     End Sub

@@ -151,8 +151,7 @@ Public Class S10F_BC_CongNoPhaiTraTheoNhomNCC
     Private Sub btnF6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Assigning the WithEvents field moves the handler to the new dialog. Because it is
         ' modeless, each new search arrives through the same event while this form stays open.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_CongNoPhaiTraTheoNhomNCC(2, o, Me.sec, lg)
         aaEventFinding.Show()
     End Sub

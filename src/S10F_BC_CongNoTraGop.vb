@@ -171,8 +171,7 @@ Public Class S10F_BC_CongNoTraGop
     End Sub
     Private Sub btnF6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' fClose is only read in Load, so cancelling this dialog leaves the form open.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_CongNoTraGop(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

@@ -168,8 +168,7 @@ Public Class S10F_BC_DoanhSoTheoNVKD
     Private Sub btnF6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Reassigning a WithEvents field moves the handler to the new dialog, so its searches
         ' refill this grid. This dialog is modeless.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_DoanhSoTheoNVKD(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

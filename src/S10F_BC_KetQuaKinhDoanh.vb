@@ -170,8 +170,7 @@ Public Class S10F_BC_KetQuaKinhDoanh
     Private Sub btnF6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Assigning a new instance to the WithEvents field moves the aaEventFinding handler to it.
         ' This dialog is modeless, so the form stays usable while it is open.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_KetQuaKinhDoanh(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

@@ -159,8 +159,7 @@ Public Class S10F_BC_NhapMuaNhomTheoNCC
     Private Sub btnF6_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnF6.Click
         ' A second dialog is opened modeless here. Load has already run, so a cancel sets fClose
         ' without closing the form, while a search reloads the grid.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_NhapMuaNhomTheoNCC(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

@@ -151,8 +151,7 @@ Public Class S10F_BC_NhapXuatTon
         ' Because aaEventFinding is WithEvents, assigning a new dialog moves the handler to it.
         ' Its search then refreshes this form in place. The dialog is modeless here, unlike at
         ' startup.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_NhapXuatTon(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

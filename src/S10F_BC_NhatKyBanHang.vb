@@ -176,8 +176,7 @@ Public Class S10F_BC_NhatKyBanHang
     Private Sub btnF6_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Assigning the WithEvents field moves the handler to this new dialog. Events from any
         ' earlier dialog are no longer handled.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_NhatKyBanHang(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

@@ -156,8 +156,7 @@ Public Class S10F_BC_NhatKyMuaHang
     Private Sub btnF6_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' This dialog is modeless. Its result comes back through the same handler, because
         ' reassigning the WithEvents field moves the handler to the new instance.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_NhatKyMuaHang(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

@@ -154,8 +154,7 @@ Public Class S10F_BC_SoQuyTienMat
     Private Sub btnF6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Assigning a new dialog to the WithEvents field moves the handler to it. Each later
         ' search from this non-modal dialog reloads the grid.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_SoQuyTienMat(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

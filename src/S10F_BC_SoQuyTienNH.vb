@@ -165,8 +165,7 @@ Public Class S10F_BC_SoQuyTienNH
     Private Sub btnF6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Mode 2 opens a modeless search; reassigning the WithEvents field moves the handler to
         ' the new instance, so each search reloads this form's grid.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_SoQuyTienNH(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

@@ -166,8 +166,7 @@ Public Class S10F_BC_THChiPhiCuaDN
     Private Sub btnF6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Opened non-modally here, so a new search reloads the grid through the same event while
         ' this window stays usable.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_THChiPhiCuaDN(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

@@ -175,8 +175,7 @@ Public Class S10F_BC_TheKho
     Private Sub btnF6_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Reassigning the WithEvents field moves the handler to this modeless dialog. Its search
         ' results arrive through aaEventFinding_aaEventFinding and reload the grid.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_TheKho(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

@@ -171,8 +171,7 @@ Partial Public Class S10F_BC_TinhHinhTH_DonHangBan
     Private Sub btnF6_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Mode 2 opens a modeless dialog; its search replaces the current criteria and reloads the
         ' grid.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_TinhHinhTH_DonHangBan(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

@@ -158,8 +158,7 @@ Public Class S10F_BC_TinhHinhTH_DonHangMua
     Private Sub btnF6_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Assigning a new dialog to the WithEvents field moves the aaEventFinding handler to it.
         ' It is shown modeless, so each F6 search refills the open grid.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_TinhHinhTH_DonHangMua(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

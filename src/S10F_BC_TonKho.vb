@@ -162,8 +162,7 @@ Public Class S10F_BC_TonKho
     Private Sub btnF6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Assigning to the WithEvents field moves the handler onto the new dialog. It is shown
         ' modeless in Finding mode and reloads through the same event.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_TonKho(FindOrViewMode.Finding, o, sec, lg)
         aaEventFinding.Show()
     End Sub

@@ -207,8 +207,7 @@ Public Class S10F_BC_TongHopHangXuatTraNCC
     Private Sub btnF6_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Assigning a new dialog to this WithEvents field moves the aaEventFinding handler to it,
         ' so its result reloads the grid. Mode 2 and Show make it non-modal this time.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_TongHopHangXuatTraNCC(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

@@ -213,8 +213,7 @@ Public Class S10F_BC_TongHopHangXuatTraTuKH
         ' Mode 2 opens the filter form without blocking. Assigning it to the WithEvents field
         ' moves the handler to the new instance, and a confirmed search reloads the grid through
         ' aaEventFinding.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_TongHopHangXuatTraTuKH(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

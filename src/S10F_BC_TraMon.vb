@@ -167,8 +167,7 @@ Public Class S10F_BC_TraMon
     Private Sub btnF6_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnF6.Click
         ' Reopens the filter dialog modelessly with mode 2; each confirmed search raises
         ' aaEventFinding again and reloads the grid.
-        If aaEventFinding IsNot Nothing AndAlso Not aaEventFinding.IsDisposed AndAlso aaEventFinding.Visible Then aaEventFinding.Activate() : Exit Sub
-        If aaEventFinding IsNot Nothing Then aaEventFinding.Dispose()
+        If KichHoatTieuChiDangMo(aaEventFinding) Then Exit Sub
         aaEventFinding = New S10F_BELTEVIK_TraMon(2, o, sec, lg)
         aaEventFinding.Show()
     End Sub

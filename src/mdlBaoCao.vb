@@ -60,6 +60,20 @@ Module mdlBaoCao
         CheckFormIsLoad = blFoundForm
     End Function
 
+    ''' <summary>
+    ''' F6 of a report: a criteria dialog still open is brought to the front (True), so that no second
+    ''' dialog takes its search event from it; one already closed is released (False).
+    ''' </summary>
+    Public Function KichHoatTieuChiDangMo(ByVal dlg As Form) As Boolean
+        If dlg Is Nothing Then Return False
+        If Not dlg.IsDisposed AndAlso dlg.Visible Then
+            dlg.Activate()
+            Return True
+        End If
+        dlg.Dispose()
+        Return False
+    End Function
+
     Public dm2 As S00_DanhMuc.S00C_DanhMuc
     Public Function GetCompanyInfo() As DataTable
         Try
