@@ -128,8 +128,7 @@ Public Class S10F_BCDoanhThuNgay
                 dtFind = dtDuLieu.Copy
                 DoDLVaoLuoi()
             Catch ex As Exception
-                fClose = True
-                If Me.IsHandleCreated Then Me.Close()
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
             End Try
         End If
     End Sub

@@ -205,11 +205,7 @@ Public Class S10F_BC_ChiPhiNhomTheoPB
 
 
             Catch ex As Exception
-                If Me.IsHandleCreated Then
-                    Me.Close()
-                Else
-                    fClose = True
-                End If
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
             End Try
         End If
     End Sub

@@ -161,11 +161,7 @@ Public Class S10F_BC_CongNoTraGop
                 dtFind = dtDuLieu.Copy
                 Call DoDLVaoLuoi()
             Catch ex As Exception
-                If Me.IsHandleCreated Then
-                    Me.Close()
-                Else
-                    fClose = True
-                End If
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
             End Try
         End If
     End Sub

@@ -155,11 +155,7 @@ Public Class S10F_BC_DoanhSoTheoNVKD
                 DoDLVaoLuoi()
             Catch ex As Exception
                 ' Any load failure closes the form, including the exception rethrown by GetList.
-                If Me.IsHandleCreated Then
-                    Me.Close()
-                Else
-                    fClose = True
-                End If
+                If Me.IsHandleCreated Then Me.Close() Else fClose = True
             End Try
         End If
     End Sub
